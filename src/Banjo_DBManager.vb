@@ -55,8 +55,8 @@ Public Class Banjo_DBManager
 
                 ' EVXA96 is checked before VALVE128, so an object matching both is stored with the
                 ' EVXA96 values.
-                Dim Tag96 = TryCast(CardData, EVXA96)
-                Dim VALVE128_ = TryCast(CardData, VALVE128)
+                Dim Tag96 = CardData.EVXTag
+                Dim VALVE128_ = CardData.ValveTag
                 If Tag96 IsNot Nothing Then
                     SQLCmd_.Parameters.Add(New SqlParameter("@UserBank", CType(CType(Tag96, EVXA96).TagUSER, UShort)))
                     SQLCmd_.Parameters.Add(New SqlParameter("@TIDBank", CType(CType(Tag96, EVXA96).TagTID, UShort)))

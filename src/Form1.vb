@@ -139,11 +139,11 @@ Public Class Form1
         'Find the first entry
 
         Dim lPorts As List(Of NorthernApex.FTDI.FTDI.DeviceInfo) = Nothing
-        Dim lStatus As NorthernApex.FTDI.FTDI.StatusCode = NorthernApex.FTDI.FTDI.StatusCode.FT_OK
+        Dim lStatus As NorthernApex.FTDI.FTDI.StatusCode = NorthernApex.FTDI.FTDI.StatusCode.Success
 
         ' FT2232C devices are added after the serial ports, by serial number. Each one is selected
         ' as it is added, so the last one found ends up selected.
-        If NorthernApex.FTDI.FTDIConnection.GetDeviceList(lPorts, lStatus) Then
+        If NorthernApex.FTDI.FTDI.GetDeviceList(lPorts, lStatus) Then
             For Each lDevice As NorthernApex.FTDI.FTDI.DeviceInfo In lPorts
                 If lDevice.ID = NorthernApex.FTDI.FTDI.DeviceIDs.DeviceID_FT2232C Then
                     cboPort.SelectedIndex = cboPort.Items.Add(lDevice.SerialNumber)

@@ -99,7 +99,7 @@ Public Class MassTagWriteManager
         Dim br As ByteReader = New ByteReader(BArr)
 
         ' Six 16-bit words make 96 bits; the previous length is kept.
-        epcMem = New EPCMemory(epcMem.Length, br.ReadUInt16s(6))
+        epcMem = New EPCMemory(epcMem.Length, br.ReadUInt16Array(6))
 
         GetNextEPCMem = epcMem
     End Function
@@ -126,6 +126,6 @@ Public Class MassTagWriteManager
 
         Dim br As ByteReader = New ByteReader(bw.ToArray)
 
-        GetNextTagId = br.ReadUInt16s(6)
+        GetNextTagId = br.ReadUInt16Array(6)
     End Function
 End Class

@@ -25,10 +25,10 @@ Public Class PLCTag
     End If
     If (Result = True) Then
       Dim Level As LogLevel = LogLevel.Debug
-      Utility.LoggerEx.WriteEntry(Level, "Tag[{0}] is changing the value...", Me)
+      Log(Level, "Tag[{0}] is changing the value...", Me)
       Me.mPreviousValue = Me.mTagValue
       Me.mTagValue = Value
-      Utility.LoggerEx.WriteEntry(Level, "Tag[{0}] is set", Me)
+      Log(Level, "Tag[{0}] is set", Me)
     End If
     Return Result
   End Function

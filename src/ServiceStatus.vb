@@ -21,11 +21,11 @@ Public Class ServiceStatus
     Me.ErrMsg = ErrMsg
   End Sub
   Public Function IsOpen() As Boolean
-    Return (Me.State = ServiceState.Open)
+    Return (Me.State = ServiceState.Connected)
   End Function
   Public Enum ServiceState
     Unknown
-    Open
-    Closed
+    Connected
+    Disconnected
   End Enum
 End Class

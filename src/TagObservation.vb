@@ -1,9 +1,9 @@
 Option Strict On
 
-Imports RenleTro.RFID
-Imports RenleTro.Banjo
-Imports RenleTro.RFID.EPCglobal
-Imports RenleTro.RFID.EPCglobal.TDS
+Imports NorthernApex.RFID
+Imports NorthernApex.Banjo
+Imports NorthernApex.RFID.EPCglobal
+Imports NorthernApex.RFID.EPCglobal.TDS
 Imports System.Xml
 Imports System.Xml.Serialization
 
@@ -58,6 +58,10 @@ Public Class TagObservation
 		FailedTag = 4
 		Visibility = 5
 		Kill = 6
+		''' <summary>
+		''' Tag cleared and verified by the mass tag clear.
+		''' </summary>
+		TagVerified = 7
 	End Enum
 	''' <summary>
 	''' Error code returned by SimplePasser when tag fails to write.
@@ -76,7 +80,7 @@ Public Class TagObservation
 		Me.EPCData = EPCData
 	End Sub
 
-	Public Sub New(ObservationTime As DateTime, TagId As RenleTro.RFID.EPCglobal.TDS.EPCEncoding, _
+	Public Sub New(ObservationTime As DateTime, TagId As NorthernApex.RFID.EPCglobal.TDS.EPCEncoding, _
 	  TagTID As String, StationName As String, ObsType As ObservationType, ErrorCode As Integer)
 		Me.New(ObservationTime, TagTID, StationName, ObsType, ErrorCode)
 		Me.TagId = TagId
@@ -116,11 +120,11 @@ Public Class TagObservation
 	End Property
 
 	<XmlIgnore()> _
-	Public Property TagId() As RenleTro.RFID.EPCglobal.TDS.EPCEncoding
+	Public Property TagId() As NorthernApex.RFID.EPCglobal.TDS.EPCEncoding
 		Get
 			Return mTagId
 		End Get
-		Set(ByVal value As RenleTro.RFID.EPCglobal.TDS.EPCEncoding)
+		Set(ByVal value As NorthernApex.RFID.EPCglobal.TDS.EPCEncoding)
 			If value IsNot Nothing Then
 				mTagId = value
 				' The hex form is stored so that EPCData and the serialized value always match the
@@ -160,6 +164,15 @@ Public Class TagObservation
 		End Set
 	End Property
 
+	''' <summary>
+	''' True when the EPC decoded to a tag type, i.e. TagId is set.
+	''' </summary>
+	Public ReadOnly Property IsValid() As Boolean
+		Get
+			Return mTagId IsNot Nothing
+		End Get
+	End Property
+
 	Public ReadOnly Property TagAsString() As String
 		Get
 			' Falls back to the raw code, which is Nothing when no tag was ever set.
@@ -186,6 +199,7 @@ Public Class TagObservation
 			Case ObservationType.FailedTag : Return "Error"
 			Case ObservationType.Visibility : Return "Visibility"
 			Case ObservationType.Kill : Return "Kill"
+			Case ObservationType.TagVerified : Return "Verified"
 			Case Else : Return "Unknown"
 		End Select
 	End Function
@@ -209,6 +223,7 @@ Public Class TagObservation
 			Case "Error" : Me.ObsType = ObservationType.FailedTag
 			Case "Visibility" : Me.ObsType = ObservationType.Visibility
 			Case "Kill" : Me.ObsType = ObservationType.Kill
+			Case "Verified" : Me.ObsType = ObservationType.TagVerified
 			' Any unrecognised text, including Nothing, becomes Unknown.
 			Case Else : Me.ObsType = ObservationType.Unknown
 		End Select

@@ -38,7 +38,7 @@ Public Class frmDuplicate
         numDevs = 0
         Dim devInfo As FTDI.DeviceInfo
         Dim listStatus As FTDI.StatusCode = FTDI.StatusCode.Success
-        If FT_CreateDeviceInfoList(numDevs, listStatus) Then
+        If FTDI.GetNumberOfDevices(numDevs, ftStatus) Then
             Console.WriteLine("Number of devices: " & numDevs.ToString())
             Console.WriteLine("")
         Else
@@ -53,8 +53,8 @@ Public Class frmDuplicate
         End If
 
         devList = Nothing
-        listStatus = FTDI.StatusCode.UNKNOWN
-        If FT_GetDeviceInfoList(devList, listStatus) Then
+        listStatus = FTDI.StatusCode.OTHER_ERROR
+        If FTDI.GetDeviceList(devList, listStatus) Then
             If devList.Count > 0 Then
                 For Each devInfo In devList
                     ' If several matching devices are listed, the last one's serial number is
@@ -92,7 +92,7 @@ Public Class frmDuplicate
     Protected Overrides Sub OnFormClosing(ByVal e As System.Windows.Forms.FormClosingEventArgs)
         MyBase.OnFormClosing(e)
         If mRdrMgr IsNot Nothing Then
-            mRdrMgr.CloseReader()
+            mRdrMgr.Dispose()
         End If
     End Sub
 
@@ -104,8 +104,8 @@ Public Class frmDuplicate
         Dim foundReader As Boolean = False
         devList = Nothing
         Dim devInfo As FTDI.DeviceInfo
-        Dim ftStatus As FTDI.StatusCode = FTDI.StatusCode.UNKNOWN
-        If FT_GetDeviceInfoList(devList, ftStatus) Then
+        Dim ftStatus As FTDI.StatusCode = FTDI.StatusCode.OTHER_ERROR
+        If FTDI.GetDeviceList(devList, ftStatus) Then
             For Each devInfo In devList
                 ' Every matching device is passed to ConnectToReader on each tick, not just the
                 ' first.
@@ -136,7 +136,7 @@ Public Class frmDuplicate
             End If
         Else
             mRdrMgr.Connect(comPort)
-            mRdrMgr.SetAntenna(ThingMagic.Antennas.Tx1Rx1)
+            mRdrMgr.Antenna = ThingMagic.Antennas.Antenna1
             mRdrMgr.InitGen2Operations()
         End If
     End Sub
@@ -171,8 +171,8 @@ Public Class frmDuplicate
             End If
         Catch ex As Exception
             Logger.Log(Logger.LogLevel.Error, "'ExceptionDetails': {0}", _
-                   NetClnUp.ErrorDescription(ex))
-            NetClnUp.SD()
+                   ex.ToString())
+            Logger.LogFlush()
         End Try
     End Sub
 
@@ -191,8 +191,8 @@ Public Class frmDuplicate
             End If
         Catch ex As Exception
             Logger.Log(Logger.LogLevel.Error, "'ExceptionDetails': {0}", _
-                   NetClnUp.ErrorDescription(ex))
-            NetClnUp.SD()
+                   ex.ToString())
+            Logger.LogFlush()
         End Try
     End Sub
 
@@ -210,7 +210,7 @@ Public Class frmDuplicate
                     Me.LblStatus.Text = "No tag present"
                 Else
                     mTagID = tagsRead(0)
-                    Me.LblTagID.Text = mTagID.EPCData
+                    Me.LblTagID.Text = mTagID.EPCString
                     Me.BtnWriteTag.Enabled = True
                 End If
                 ' Read is re-enabled whatever the outcome, because the click handler disabled it.
@@ -218,8 +218,8 @@ Public Class frmDuplicate
             End If
         Catch ex As Exception
             Logger.Log(Logger.LogLevel.Error, "'ExceptionDetails': {0}", _
-                   NetClnUp.ErrorDescription(ex))
-            NetClnUp.SD()
+                   ex.ToString())
+            Logger.LogFlush()
         End Try
     End Sub
 
@@ -251,8 +251,8 @@ Public Class frmDuplicate
             End If
         Catch ex As Exception
             Logger.Log(Logger.LogLevel.Error, "'ExceptionDetails': {0}", _
-                   NetClnUp.ErrorDescription(ex))
-            NetClnUp.SD()
+                   ex.ToString())
+            Logger.LogFlush()
         End Try
     End Sub
 
@@ -277,7 +277,7 @@ Public Class frmDuplicate
     Private Sub btnWriteTag_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnWriteTag.Click
         If mRdrMgr IsNot Nothing Then
             ' Writes the EPC from the last single-tag read.
-            mRdrMgr.WriteLoopWriteTag(0, New EPCMemory(mTagID.EPCData))
+            mRdrMgr.Gen2WriteEPC(0, New EPCMemory(mTagID.EPCString))
         End If
     End Sub
 
@@ -307,9 +307,9 @@ Public Class frmDuplicate
 
     Private Sub nudTXPower_ValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles NudTXPower.ValueChanged
         ' The designer range is -500 to 300. CInt rounds half to even, so the designer's start
-        ' value of 0.50 is sent as 0, and 2.5 would be sent as 2. Each step of the control calls
-        ' SetPower.
-        mRdrMgr.SetPower(CInt(Me.NudTXPower.Value))
+        ' value of 0.50 is sent as 0, and 2.5 would be sent as 2. Each step of the control sets
+        ' TransmitPower.
+        mRdrMgr.TransmitPower = CInt(Me.NudTXPower.Value)
     End Sub
 
 

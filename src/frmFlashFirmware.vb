@@ -40,12 +40,12 @@ Public Class frmFlashFirmware
         Dim ret As FTDI.StatusCode = FTDI.StatusCode.SUCCESS
 
         ' Call FTDI function
-        If FTDI.GetNumberOfEmbeddedDevices(numDevs, ret) Then
-            LogMsg("Number of devices: " & numDevs.ToString())
-            LogMsg("")
+        If FTDI.GetNumberOfDevices(numDevs, hwCountRet) Then
+            Log(LogLevel.Info, "Number of devices: " & numDevs.ToString())
+            Log(LogLevel.Info, "")
         Else
             'show failure message
-            LogMsg(My.Resources.FTDIGetDevices & hwCountRet.ToString() & My.Resources.ReturnCode)
+            Log(LogLevel.Info, My.Resources.FTDIGetDevices & hwCountRet.ToString() & My.Resources.ReturnCode)
             Return Nothing
         End If
 
@@ -53,7 +53,7 @@ Public Class frmFlashFirmware
         ' driver reported no devices.
         If numDevs = 0 Then
             'no reader hw connected
-            LogMsg(My.Resources.FTDIGetDevices & hwCountRet.ToString() & My.Resources.ReturnCode)
+            Log(LogLevel.Info, My.Resources.FTDIGetDevices & hwCountRet.ToString() & My.Resources.ReturnCode)
             Return Nothing
         End If
 
@@ -68,13 +68,13 @@ Public Class frmFlashFirmware
                 If Devinfo.ID = GEMINI_UHF_PID OrElse Devinfo.ID = M6e_DevKit_PID Then
                     FTDButton = Devinfo.SerialNumber
                 End If
-                LogMsg("Dev Flags=" & String.Format("{0}", Devinfo.Flags))
-                LogMsg("Dev Type=" & Devinfo.Type.ToString())
-                LogMsg("Dev ID=" & String.Format("{0}", Devinfo.ID))
-                LogMsg("Dev LocId=" & String.Format("{0}", Devinfo.LocId))
-                LogMsg("    SerialNumber=" & Devinfo.SerialNumber)
-                LogMsg("    Description=" & Devinfo.Description)
-                LogMsg("")
+                Log(LogLevel.Info, "Dev Flags=" & String.Format("{0}", Devinfo.Flags))
+                Log(LogLevel.Info, "Dev Type=" & Devinfo.Type.ToString())
+                Log(LogLevel.Info, "Dev ID=" & String.Format("{0}", Devinfo.ID))
+                Log(LogLevel.Info, "Dev LocId=" & String.Format("{0}", Devinfo.LocId))
+                Log(LogLevel.Info, "    SerialNumber=" & Devinfo.SerialNumber)
+                Log(LogLevel.Info, "    Description=" & Devinfo.Description)
+                Log(LogLevel.Info, "")
             Next
         End If
 
@@ -91,8 +91,8 @@ Public Class frmFlashFirmware
         CheckHW()
 
         ' Set logger level and title 
-        Logger.SetLogLevel(LogLevel.LEVEL_ALL)
-        Logger.Log(LogLevel.LEVEL_INFO, My.Resources.TestApplicationVersion & My.Application.Info.Version.ToString)
+        Logger.SetLogLevel(LogLevel.Trace)
+        Logger.Log(LogLevel.Info, My.Resources.TestApplicationVersion & My.Application.Info.Version.ToString)
 
         'Start to find the reader
         FindReaderTimer.Start()
@@ -103,7 +103,7 @@ Public Class frmFlashFirmware
         MyBase.OnFormClosing(e)
 
         If m_objRdrMgr IsNot Nothing Then
-            m_objRdrMgr.Stop()
+            m_objRdrMgr.Dispose()
         End If
 
     End Sub
@@ -114,7 +114,7 @@ Public Class frmFlashFirmware
         ' tick. It is restarted only when no matching reader was found, so polling ends once a
         ' reader is seen.
         FindReaderTimer.Enabled = False
-        Logger.Log(LogLevel.LEVEL_INFO, My.Resources.Timer_Tick)
+        Logger.Log(LogLevel.Info, My.Resources.Timer_Tick)
         Dim ConnectedHW As Boolean = False
 
         'List the current FTDI devices...
@@ -133,7 +133,7 @@ Public Class frmFlashFirmware
             Next
         End If
 
-        Logger.Log(LogLevel.LEVEL_INFO, My.Resources.DeviceConnected, ConnectedHW.ToString())
+        Logger.Log(LogLevel.Info, My.Resources.DeviceConnected, ConnectedHW.ToString())
 
         If Not (ConnectedHW) Then
             FindReaderTimer.Enabled = True
@@ -142,14 +142,14 @@ Public Class frmFlashFirmware
     End Sub
 
     Private Sub FindReader(ByVal ReaderName As String)
-        Logger.Log(LogLevel.LEVEL_INFO, "Find reader {0}", ReaderName)
+        Logger.Log(LogLevel.Info, "Find reader {0}", ReaderName)
 
-        ' An already connected manager only needs configuring; otherwise connect on antenna RX1TX1
+        ' An already connected manager only needs configuring; otherwise connect on antenna Antenna1
         ' and start, and the result arrives later through the manager's events.
         If m_objRdrMgr.IsConnected Then
 
             'configure the reader manager
-            Dim ret As Boolean = m_objRdrMgr.ConfigReaderManager(0)
+            Dim ret As Boolean = m_objRdrMgr.OpenReader(0)
             ' A successful configuration enables the flash button whatever the firmware version
             ' is.
             If ret Then
@@ -163,9 +163,9 @@ Public Class frmFlashFirmware
 
             'connect to the reader
             m_objRdrMgr.Connect(ReaderName)
-            m_objRdrMgr.Setantenna(Antennas.RX1TX1)
+            m_objRdrMgr.Antenna = Antennas.Antenna1
             'start
-            m_objRdrMgr.[Start]()
+            m_objRdrMgr.InitGen2Operations()
 
         End If
 
@@ -194,9 +194,9 @@ Public Class frmFlashFirmware
                 If (isConnected) Then
                     ReaderStatusLabel.Text = My.Resources.ConnectedReader
                     tagInfoevent = True
-                    Logger.Log(LogLevel.LEVEL_INFO, "Connected to {0} ({1})", m_objRdrMgr.PCBKey, m_objRdrMgr.ReaderName)
+                    Logger.Log(LogLevel.Info, "Connected to {0} ({1})", m_objRdrMgr.PCBKey, m_objRdrMgr.ReaderName)
                 Else
-                    Logger.Log(LogLevel.LEVEL_INFO, "Reader connection lost")
+                    Logger.Log(LogLevel.Info, "Reader connection lost")
                     ReaderStatusLabel.Text = My.Resources.LostReader
                 End If
             End If
@@ -231,7 +231,7 @@ Public Class frmFlashFirmware
                 Dim d As New M5eControl.ReaderInformationChangeDelegate(AddressOf m_objRdrMgr_ReaderInformationChange)
                 BeginInvoke(d, sender, rdrInfo, validation)
             Else
-                Logger.Log(LogLevel.LEVEL_INFO, My.Resources.TraceSendUpdatedReaderInfo, sender.PCBKey, rdrInfo.ToString())
+                Logger.Log(LogLevel.Info, My.Resources.TraceSendUpdatedReaderInfo, sender.PCBKey, rdrInfo.ToString())
 
                 'Get the FW Ver
                 Dim Fwver As Version = rdrInfo.FirmwareVersion
@@ -280,7 +280,7 @@ Public Class frmFlashFirmware
                 'Show it in the status label
                 StatusLabel.Text = FwStatus
 
-                Logger.Log(LogLevel.LEVEL_ALL, FwStatus)
+                Logger.Log(LogLevel.Trace, FwStatus)
             End If
         Catch objException As Exception
             Logger.Log(LogLevel.LEVEL_FATAL, My.Resources.ReaderInfoChangeException, objException.ToString)
@@ -331,7 +331,7 @@ Public Class frmFlashFirmware
                 Return
         End Select
 
-        Logger.Log(LogLevel.LEVEL_ALL, My.Resources.Flash_Firmware)
+        Logger.Log(LogLevel.Trace, My.Resources.Flash_Firmware)
         'Change The Firmware
         StatusLabel.Text = My.Resources.defaultFW
         ' The button is disabled before the image is handed over so a second click cannot start

@@ -18,10 +18,10 @@ Partial Public Class frmInitialize
         Dim devList As List(Of FTDI.DeviceInfo)
         Dim stsRes As FTDI.StatusCode
         Dim sRtn As String = Nothing
-        stsRes = FTDI.StatusCode.FT_OK
+        stsRes = FTDI.StatusCode.Success
         iNum = 0
-        Dim stsRes2 As FTDI.StatusCode = FTDI.StatusCode.FT_OK
-        If FTDI.GetNumberOfDevices(iNum, stsRes2) Then
+        Dim stsRes2 As FTDI.StatusCode = FTDI.StatusCode.Success
+        If FTDI.GetNumberOfDevices(iNum, stsRes) Then
             Console.WriteLine("Number of FTDI devices: " & iNum.ToString())
             Console.WriteLine("")
         Else
@@ -35,8 +35,8 @@ Partial Public Class frmInitialize
             Return Nothing
         End If
         devList = Nothing
-        stsRes2 = FTDI.StatusCode.FT_OK
-        If FTDI.GetDevices(devList, stsRes2) Then
+        stsRes2 = FTDI.StatusCode.Success
+        If FTDI.GetDeviceList(devList, stsRes2) Then
             ' An empty list also falls through to return Nothing.
             If Not devList.Count <= 0 Then
                 For Each devInfo As FTDI.DeviceInfo In devList
@@ -84,7 +84,7 @@ Partial Public Class frmInitialize
     ''' <summary>
     ''' Save module configuration and shut down the reader.
     ''' </summary>
-    Private Sub SaveSettingsOnClose(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs)
+    Private Sub SaveSettingsOnClose(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
         ModuleConfiguration.AutoDetect = AutoConnectCheckBox.Checked
 
@@ -96,13 +96,13 @@ Partial Public Class frmInitialize
 
         'Shutdown RfidReader
         If Reader IsNot Nothing Then
-            Reader.Shutdown()
+            Reader.Dispose()
         End If
 
     End Sub
 
     Private Sub LoadDeviceList()
-        Dim adi As String() = FTDI.GetAllDeviceIds()
+        Dim adi As String() = MercuryFactory.GetPortNames()
         PortComboBox.Items.Clear()
         ' Only the port IDs are sorted. Matching serial numbers are appended after them unsorted,
         ' and the last one appended stays selected.
@@ -114,8 +114,8 @@ Partial Public Class frmInitialize
         Dim devList As List(Of FTDI.DeviceInfo)
         Dim stsRes2 As FTDI.StatusCode
         devList = Nothing
-        stsRes2 = FTDI.StatusCode.FT_OK
-        If FTDI.GetDevices(devList, stsRes2) Then
+        stsRes2 = FTDI.StatusCode.Success
+        If FTDI.GetDeviceList(devList, stsRes2) Then
             For Each devInfo As FTDI.DeviceInfo In devList
                 If devInfo.ID = &H4036001 OrElse devInfo.ID = &H4036015 Then
                     ' Items.Add returns the index of the new item, so each matching serial number
@@ -152,9 +152,9 @@ Partial Public Class frmInitialize
     ''' <summary>
     ''' Try to connect to ThingMagic using values from form controls.
     ''' </summary>
-    Private Sub HandleConnectClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub HandleConnectClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ScanButton.Click
 
-        If Reader.Connected Then
+        If Reader.IsConnected Then
             ' If the disconnect fails, the controls are left in their connected state.
             If Reader.Disconnect(1000) Then
                 _featureEnabled = False
@@ -181,7 +181,7 @@ Partial Public Class frmInitialize
             Else
                 Reader.Region = RegionCodes.NA
             End If
-            Reader.Antenna = Antennas.Port1
+            Reader.Antenna = Antennas.Antenna1
             ' The UI is updated here only through the ConnectionStatusChanged handler.
             Reader.Connect()
         End If

@@ -1,8 +1,8 @@
 Imports System.Text.RegularExpressions
 
-Imports RenleTro
-Imports RenleTro.RFID.ThingMagic
-Imports RenleTro.RFID.EPCglobal.TDS
+Imports NorthernApex
+Imports NorthernApex.RFID.ThingMagic
+Imports NorthernApex.RFID.EPCglobal.TDS
 Imports ManagedCodeHelpers
 Imports MercuryAPITest.M5eControl
 
@@ -26,11 +26,11 @@ Partial Public Class frmInitialize
 
         Catch ex As Exception
             Log(Logger.LogLevel.Error, "HandleKillTagResponse: {0}", New Object() {ex.ToString()})
-            FlushLogger()
+            LogFlush()
         End Try
     End Sub
 
-    Private Sub HandleReaderChipIdChange(ByVal sender As M5eControl, ByVal NewChipId As UInt32)
+    Private Sub HandleReaderChipIdChange(ByVal sender As M5eControl, ByVal NewChipId As UInt32) Handles Reader.ReaderChipIdChange
         If Me.InvokeRequired Then
             BeginInvoke(New ReaderChipIdChangeDelegate(AddressOf HandleReaderChipIdChange), New Object() {sender, NewChipId})
             Return
@@ -42,7 +42,7 @@ Partial Public Class frmInitialize
     End Sub
 
 
-    Private Sub HandleReaderInformationChange(ByVal sender As M5eControl, ByVal ReaderInfo As ReaderInformation, ByVal DisplayString As String)
+    Private Sub HandleReaderInformationChange(ByVal sender As M5eControl, ByVal ReaderInfo As ReaderInformation, ByVal DisplayString As String) Handles Reader.ReaderInformationChange
         Try
             If Me.InvokeRequired Then
                 BeginInvoke(New ReaderInformationChangeDelegate(AddressOf HandleReaderInformationChange), New Object() {sender, ReaderInfo, DisplayString})
@@ -56,11 +56,11 @@ Partial Public Class frmInitialize
             PowerUpDown.Minimum = New Decimal(sender.MinimumPort)
         Catch ex As Exception
             Log(Logger.LogLevel.Error, "HandleReaderInformationChange: {0}", New Object() {ex.ToString()})
-            FlushLogger()
+            LogFlush()
         End Try
     End Sub
 
-    Private Sub HandleRfidTagsRead(ByVal sender As M5eControl, ByVal Tags As System.Collections.Generic.List(Of RenleTro.RFID.ThingMagic.C1G2.RFIDTag))
+    Private Sub HandleRfidTagsRead(ByVal sender As M5eControl, ByVal Tags As System.Collections.Generic.List(Of NorthernApex.RFID.ThingMagic.C1G2.RFIDTag)) Handles Reader.RFIDTagsRead
         Try
             If InvokeRequired Then
                 BeginInvoke(New RFIDTagsReadDelegate(AddressOf HandleRfidTagsRead), New Object() {sender, Tags})
@@ -77,20 +77,20 @@ Partial Public Class frmInitialize
                 If tag.TagDataLength > 255 Then
                     ' {0,3} right-aligns the index in three characters, so " 7" lines up with
                     ' "12".
-                    TagListBox.Items.Add(String.Format("#{0,3}: {1}, Port: {2}, RSSI: {3}, EPC: {4}", i, tag.ID, CStr(tag.Port), tag.RSSI.ToString(), tag.IDHex))
+                    TagListBox.Items.Add(String.Format("#{0,3}: {1}, Port: {2}, RSSI: {3}, EPC: {4}", i, tag.EPCString, CStr(tag.Port), tag.RSSI.ToString(), tag.EPCString))
                 Else
-                    TagListBox.Items.Add(String.Format("#{0,3}: {1}, Port: {2}, RSSI: {3}", i, tag.ID, CStr(tag.Port), tag.RSSI.ToString()))
+                    TagListBox.Items.Add(String.Format("#{0,3}: {1}, Port: {2}, RSSI: {3}", i, tag.EPCString, CStr(tag.Port), tag.RSSI.ToString()))
                 End If
 
                 i = i + 1
             Next
         Catch ex As Exception
             Log(Logger.LogLevel.Error, "HandleRfidTagsRead: {0}", New Object() {ex.ToString()})
-            FlushLogger()
+            LogFlush()
         End Try
     End Sub
 
-    Private Sub HandleStatusChange(ByVal sender As M5eControl, ByVal State As M5eControl.CtrlState)
+    Private Sub HandleStatusChange(ByVal sender As M5eControl, ByVal State As M5eControl.CtrlState) Handles Reader.StatusChange
         Try
             If Me.InvokeRequired Then
                 BeginInvoke(New StatusChangeDelegate(AddressOf HandleStatusChange), New Object() {sender, State})
@@ -129,7 +129,7 @@ Partial Public Class frmInitialize
             End Select
         Catch ex As Exception
             Log(Logger.LogLevel.Error, "HandleStatusChange: {0}", New Object() {ex.ToString()})
-            FlushLogger()
+            LogFlush()
         End Try
     End Sub
 
@@ -138,23 +138,23 @@ Partial Public Class frmInitialize
     ''' <summary>
     ''' When not connected, this click only connects, and a second click starts reading.
     ''' </summary>
-    Private Sub OnReadButtonClick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnReadButtonClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ConnectButton.Click
         If Reader.IsConnected Then
             Reader.StartReading(0)
         Else
-            Reader.Connect(0)
+            Reader.Connect()
         End If
     End Sub
 
-    Private Sub OnStopButtonClick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub OnStopButtonClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles EighthButton.Click
         If Reader.IsReading Then
             Reader.StopReading(0)
         Else
-            Reader.Connect(0)
+            Reader.Connect()
         End If
     End Sub
 
-    Private Sub OnWriteEpcClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnWriteEpcClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FifthButton.Click
         Dim address As EPCMemory
         ' Two by default and four when EnableCheckBox is checked. The padded width is twice this
         ' value.

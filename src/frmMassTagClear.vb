@@ -31,35 +31,35 @@ Public Class frmMassTagClear
         tmpStatusCode = Nothing
         numDevices = 0
 
-        If (DeviceCount(numDevices) = StatusCode.Success) Then
-            LogWriteLine("OSMgr: Device count = " & numDevices.ToString)
-            LogWriteLine("")
+        If (GetNumberOfDevices(numDevices, tmpStatusCode)) Then
+            Log(LogLevel.Info, "OSMgr: Device count = " & numDevices.ToString)
+            Log(LogLevel.Info, "")
         Else
-            LogWriteLine("OSMgr: (NumDevices)Error getting the device count  - " & tmpStatusCode.ToString & " !")
+            Log(LogLevel.Info, "OSMgr: (NumDevices)Error getting the device count  - " & tmpStatusCode.ToString & " !")
             Return Nothing
         End If
 
         ' With zero devices, the code returns before the list is requested.
         If (numDevices = 0) Then
-            LogWriteLine("OSMgr: (NumDevices)Error getting the device count  - " & tmpStatusCode.ToString & " !")
+            Log(LogLevel.Info, "OSMgr: (NumDevices)Error getting the device count  - " & tmpStatusCode.ToString & " !")
             Return Nothing
         End If
 
         deviceList = Nothing
 
-        If (GetDeviceList(deviceList) = StatusCode.Success) Then
+        If (GetDeviceList(deviceList, tmpStatusCode)) Then
             If (deviceList.Count > 0) Then
                 For Each device As DeviceInfo In deviceList
                     If (device.ID = GEMINI_UHF_PID) OrElse (device.ID = M6e_DevKit_PID) Then
                         rVal = device.SerialNumber
                     End If
-                    LogWriteLine("FTDI: Flags=" & String.Format("{0:X}", device.Flags))
-                    LogWriteLine("FTDI: Type=" & device.Type.ToString)
-                    LogWriteLine("FTDI: ID=" & String.Format("{0:X}", device.ID))
-                    LogWriteLine("FTDI: LocId=" & String.Format("{0:X}", device.LocId))
-                    LogWriteLine("FTDI: Serial=" & device.SerialNumber)
-                    LogWriteLine("FTDI: Desc=" & device.Description)
-                    LogWriteLine("")
+                    Log(LogLevel.Info, "FTDI: Flags=" & String.Format("{0:X}", device.Flags))
+                    Log(LogLevel.Info, "FTDI: Type=" & device.Type.ToString)
+                    Log(LogLevel.Info, "FTDI: ID=" & String.Format("{0:X}", device.ID))
+                    Log(LogLevel.Info, "FTDI: LocId=" & String.Format("{0:X}", device.LocId))
+                    Log(LogLevel.Info, "FTDI: Serial=" & device.SerialNumber)
+                    Log(LogLevel.Info, "FTDI: Desc=" & device.Description)
+                    Log(LogLevel.Info, "")
                 Next
             End If
         End If
@@ -115,7 +115,7 @@ Public Class frmMassTagClear
 
         Dim deviceList As List(Of DeviceInfo) = Nothing
 
-        If (GetDeviceList(deviceList) = StatusCode.Success) Then
+        If (GetDeviceList(deviceList, Nothing)) Then
             For Each device As DeviceInfo In deviceList
                 If (device.ID = GEMINI_UHF_PID) OrElse (device.ID = M6e_DevKit_PID) Then
                     ' Items.Add returns the new index, so the last matching device ends up
@@ -149,7 +149,7 @@ Public Class frmMassTagClear
             End If
             'Call the connect - identical to the other sample programs and no option here for the user but they may
             'want to connect to M6e modules or other thingmagic readers
-            mRdrMgr.Antennas = Antennas.AS_READ_ONLY
+            mRdrMgr.Antenna = Antennas.AS_READ_ONLY
             mRdrMgr.Connect()
         End If
     End Sub
@@ -207,7 +207,7 @@ Public Class frmMassTagClear
                 ReaderStatusLabel.Text = "Disconnected"
             End If
         Catch ex As Exception
-            LogWriteLine(Logger.LogLevel.elTrace, "Exception M6eConnectDisconnected : {0}", ex.Message)
+            Log(Logger.LogLevel.Trace, "Exception M6eConnectDisconnected : {0}", ex.Message)
             Logger.LogFlush()
         End Try
     End Sub
@@ -230,14 +230,14 @@ Public Class frmMassTagClear
     ''' updates the Status column.
     ''' </summary>
     Private Sub AddTagTIDToList(ByVal tr As TagRecord)
-        Dim row As Integer = TagListView.Items.IndexOfKey((tr.FullTID))
+        Dim row As Integer = TagListView.Items.IndexOfKey((tr.TagTID))
         ' Row numbers are 1-based in arrival order: with 3 rows, the next new tag gets "4".
         Dim nNewIndex As Integer = TagListView.Items.Count + 1
 
 
         If (row = (-1)) Then
-            Dim lvi As ListViewItem = New ListViewItem(New String() {CStr(nNewIndex), tr.FullTID, tr.EPC.ToString, tr.Status.ToString})
-            lvi.Name = tr.FullTID
+            Dim lvi As ListViewItem = New ListViewItem(New String() {CStr(nNewIndex), tr.TagTID, tr.NewTag.ToString, tr.Status.ToString})
+            lvi.Name = tr.TagTID
             TagListView.Items.Add(lvi)
             TagListView.TopItem = lvi
         Else
@@ -247,17 +247,17 @@ Public Class frmMassTagClear
 
         ' Only a verified status adds to the count and records an observation. Reads and write
         ' results only update the list.
-        If (tr.Status = WriteTag.write_status.obs_WRITEVerified) Then
+        If (tr.Status = TagRecord.TagStatus.Verified) Then
             intMassTagVerifiedCount = intMassTagVerifiedCount + 1
             Dim [to] As TagObservation = New TagObservation
             With [to]
                 .Antenna = 0
-                .ObservationDate = tr.ObservationTime
+                .ObservationDate = tr.LastSeen
                 .ObsType = TagObservation.ObservationType.TagVerified
-                .RFIDTID = tr.FullTID
-                .RFIDEPC = tr.EPC.EPCData
+                .RFIDTID = tr.TagTID
+                .EPCData = tr.NewTag.EPCString
             End With
-            AddObservation(([to]))
+            Banjo_DBManager.LogTagObservation(([to]))
         End If
         ' The label shows verified records, not the number of rows.
         CountLabel.Text = intMassTagVerifiedCount.ToString
@@ -311,15 +311,15 @@ Public Class frmMassTagClear
                 Return
             End If
 
-            FirmwareVersionLabel.Text = Info.FirmwareVersion
+            FirmwareVersionLabel.Text = Info.SWVersion
             ReaderSerialLabel.Text = Port
             ' This replaces the 5 to 30 range set in the designer with the reader's limits. If
             ' narrowing the range moves Value, ValueChanged fires and sends the new power to the
             ' reader.
-            TxPowerUpDown.Minimum = sender.GetMinTxPower
-            TxPowerUpDown.Maximum = sender.GetMaxTxPower
+            TxPowerUpDown.Minimum = sender.MinTransmitPower
+            TxPowerUpDown.Maximum = sender.MaxTransmitPower
         Catch ex As Exception
-            LogWriteLine(Logger.LogLevel.elTrace, "Exception ReaderInformationChanged : {0}", ex.Message)
+            Log(Logger.LogLevel.Trace, "Exception ReaderInformationChanged : {0}", ex.Message)
             Logger.LogFlush()
         End Try
 
@@ -358,7 +358,7 @@ Public Class frmMassTagClear
             End Select
 
         Catch ex As Exception
-            LogWriteLine(Logger.LogLevel.elTrace, "Exception StatusChanged : {0}", ex.Message)
+            Log(Logger.LogLevel.Trace, "Exception StatusChanged : {0}", ex.Message)
             Logger.LogFlush()
         End Try
     End Sub
@@ -370,7 +370,7 @@ Public Class frmMassTagClear
     Private Sub nudTXPower_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles TxPowerUpDown.ValueChanged
         ' Every change is pushed to the reader manager, including ones made in OnLoad before any
         ' connection.
-        mRdrMgr.TxPower = TxPowerUpDown.Value
+        mRdrMgr.TransmitPower = TxPowerUpDown.Value
     End Sub
 
 

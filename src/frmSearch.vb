@@ -33,11 +33,11 @@ Public Class frmSearch
         ' that is what ConnectStr gets.
         thisReader.ConnectStr = mstrConnectionString
 
-        ' Handlers go on before ConnectFuncAsync so the first status callback is not missed.
-        AddHandler thisReader.ConnectionStatusCallback, AddressOf Reader_ConnectionStatusChanged
-        AddHandler thisReader.RFIDTagsCallback, AddressOf Reader_TagsRead
+        ' Handlers go on before Connect so the first status callback is not missed.
+        AddHandler thisReader.ConnectionStatusChanged, AddressOf Reader_ConnectionStatusChanged
+        AddHandler thisReader.RFIDTagsRead, AddressOf Reader_TagsRead
 
-        thisReader.ConnectFuncAsync()
+        thisReader.Connect()
 
     End Sub
 
@@ -46,10 +46,10 @@ Public Class frmSearch
 
         ' Handlers come off before the async disconnect so later events from this reader do not
         ' reach the form.
-        RemoveHandler thisReader.RFIDTagsCallback, AddressOf Reader_TagsRead
-        RemoveHandler thisReader.ConnectionStatusCallback, AddressOf Reader_ConnectionStatusChanged
+        RemoveHandler thisReader.RFIDTagsRead, AddressOf Reader_TagsRead
+        RemoveHandler thisReader.ConnectionStatusChanged, AddressOf Reader_ConnectionStatusChanged
 
-        Dim blnResult As Boolean = thisReader.DisonnectFunctionAsync()
+        Dim blnResult As Boolean = thisReader.Disconnect(0)
 
         thisReader = Nothing
 
@@ -72,7 +72,7 @@ Public Class frmSearch
                 TxPowerUpDown.Maximum = CDec(thisReader.MaxTransmitPower)
 
                 'Start read
-                thisReader.AutoRead(True)
+                thisReader.StartReading(0)
             End If
         End If
     End Sub
@@ -88,10 +88,10 @@ Public Class frmSearch
             mblnIsTagView = False
             For Each thisTag As C1G2.RFIDTag In tags
                 mintNewIndex = -1
-                mintNewIndex = TagListGrid.Rows.Add(New String() {thisTag.TagID(), thisTag.RSSI.ToString()})
+                mintNewIndex = TagListGrid.Rows.Add(New String() {thisTag.EPCString, thisTag.RSSI.ToString()})
 
                 'Keep the filtered tag selected.
-                If (thisTag.TagID() = mstrTagFilter) Then
+                If (thisTag.EPCString = mstrTagFilter) Then
                     ' VB compares a Nothing filter as "", so with no filter set only an empty
                     ' TagID reaches here.
                     TagListGrid.Rows(mintNewIndex).Selected = True
