@@ -58,24 +58,24 @@ Public Class Banjo_DBManager
                 Dim Tag96 = CardData.EVXTag
                 Dim VALVE128_ = CardData.ValveTag
                 If Tag96 IsNot Nothing Then
-                    SQLCmd_.Parameters.Add(New SqlParameter("@UserBank", CType(CType(Tag96, EVXA96).TagUSER, UShort)))
-                    SQLCmd_.Parameters.Add(New SqlParameter("@TIDBank", CType(CType(Tag96, EVXA96).TagTID, UShort)))
-                    SQLCmd_.Parameters.Add(New SqlParameter("@ReservedBank", CType(CType(Tag96, EVXA96).TagRES, UShort)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@UserBank", CType(CType(Tag96, EVXA96).TagUSER, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@TIDBank", CType(CType(Tag96, EVXA96).TagTID, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@ReservedBank", CType(CType(Tag96, EVXA96).TagRES, Integer)))
                     SQLCmd_.Parameters.Add(New SqlParameter("@EPCBank", CType(CType(Tag96, EVXA96).TagEPC, String)) With {.Size = 16, .IsNullable = True})
-                    SQLCmd_.Parameters.Add(New SqlParameter("@UserBankValid", CType(CType(Tag96, EVXA96).IsValidUSER, UShort)))
-                    SQLCmd_.Parameters.Add(New SqlParameter("@TIDBankValid", CType(CType(Tag96, EVXA96).IsValidTID, UShort)))
-                    SQLCmd_.Parameters.Add(New SqlParameter("@ReservedBankValid", CType(CType(Tag96, EVXA96).IsValidRES, UShort)))
-                    SQLCmd_.Parameters.Add(New SqlParameter("@EPCBankValid", CType(CType(Tag96, EVXA96).IsValidEPC, UShort)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@UserBankValid", CType(CType(Tag96, EVXA96).IsValidUSER, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@TIDBankValid", CType(CType(Tag96, EVXA96).IsValidTID, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@ReservedBankValid", CType(CType(Tag96, EVXA96).IsValidRES, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@EPCBankValid", CType(CType(Tag96, EVXA96).IsValidEPC, Integer)))
 
                 ElseIf VALVE128_ IsNot Nothing Then
-                    SQLCmd_.Parameters.Add(New SqlParameter("@UserBank", CType(CType(VALVE128_, VALVE128).TagUSER, UShort)))
-                    SQLCmd_.Parameters.Add(New SqlParameter("@TIDBank", CType(CType(VALVE128_, VALVE128).TagTID, UShort)))
-                    SQLCmd_.Parameters.Add(New SqlParameter("@ReservedBank", CType(CType(VALVE128_, VALVE128).TagRES, UShort)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@UserBank", CType(CType(VALVE128_, VALVE128).TagUSER, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@TIDBank", CType(CType(VALVE128_, VALVE128).TagTID, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@ReservedBank", CType(CType(VALVE128_, VALVE128).TagRES, Integer)))
                     SQLCmd_.Parameters.Add(New SqlParameter("@EPCBank", CType(CType(VALVE128_, VALVE128).TagEPC, String)) With {.Size = 16, .IsNullable = True})
-                    SQLCmd_.Parameters.Add(New SqlParameter("@UserBankValid", CType(CType(VALVE128_, VALVE128).IsValidUSER, UShort)))
-                    SQLCmd_.Parameters.Add(New SqlParameter("@TIDBankValid", CType(CType(VALVE128_, VALVE128).IsValidTID, UShort)))
-                    SQLCmd_.Parameters.Add(New SqlParameter("@ReservedBankValid", CType(CType(VALVE128_, VALVE128).IsValidRES, UShort)))
-                    SQLCmd_.Parameters.Add(New SqlParameter("@EPCBankValid", CType(CType(VALVE128_, VALVE128).IsValidEPC, UShort)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@UserBankValid", CType(CType(VALVE128_, VALVE128).IsValidUSER, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@TIDBankValid", CType(CType(VALVE128_, VALVE128).IsValidTID, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@ReservedBankValid", CType(CType(VALVE128_, VALVE128).IsValidRES, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@EPCBankValid", CType(CType(VALVE128_, VALVE128).IsValidEPC, Integer)))
                 Else
                     ' Observations of any other type still get a row, with every bank column and
                     ' bank-valid flag set to NULL.
@@ -107,7 +107,7 @@ Public Class Banjo_DBManager
 
     ''' <summary>
     ''' The connection is disposed as soon as the open attempt finishes. A state event is raised
-    ''' only if the data source is the tracking DB name.
+    ''' only if the data source is the tracking DB server.
     ''' </summary>
     Friend Shared Function TestConnection(ByVal ConnStr_ As String) As Boolean
         Dim Ret = False
@@ -151,10 +151,10 @@ Public Class Banjo_DBManager
             ErrMsg_ = ex.Message
             LOG(LogLevel.Debug, ex)
         End Try
-        ' Only connections whose data source equals the service name update the shared status.
-        ' BuildConnectionString uses that name as the server, so its connections always qualify.
+        ' Only connections to the tracking DB server update the shared status. BuildConnectionString
+        ' uses that server, so its connections always qualify.
         Dim State_ As String = SQLConn_.DataSource
-        If State_ = GalaxyTrackDB_ServiceName Then
+        If State_ = My.Settings.TrackingDbServer Then
             SendConnectionStateEvent(_serviceStatus, Ret_, ErrMsg_)
         End If
         Return Ret_
@@ -176,7 +176,8 @@ Public Class Banjo_DBManager
 
     Friend Shared Function BuildConnectionString() As String
 
-        Return ConnString("AF", GalaxyTrackDB_ServiceName, True, Nothing, Nothing)
+        ' The server and login are settings: a blank user name means integrated security.
+        Return ConnString("AF", My.Settings.TrackingDbServer, My.Settings.TrackingDbUser = "", My.Settings.TrackingDbUser, My.Settings.TrackingDbPassword)
     End Function
 
     <MethodImpl(MethodImplOptions.NoInlining Or MethodImplOptions.NoOptimization)>

@@ -408,6 +408,8 @@ Namespace NorthernApex.StandIn
         Public Sub Record(t As StandInTag, port As Integer, tid As UInt16())
             Dim epc As Byte() = t.EpcBytes()
             Dim key As String = StandInField.ToHex(epc)
+            ' Tags read together with their TID stay apart even when they share an EPC.
+            If tid IsNot Nothing Then key &= "/" & StandInField.ToHex(StandInField.WordsToBytes(tid))
             If UniqueByAntenna Then key &= "@" & port.ToString(CultureInfo.InvariantCulture)
             Dim e As BufferEntry = Nothing
             For Each x As BufferEntry In Buffer

@@ -897,10 +897,9 @@ Namespace NorthernApex.RFID.ThingMagic.C1G2
             End Get
         End Property
 
+        ''' <summary>The tag as it is listed: its EPC in hex.</summary>
         Public Overrides Function ToString() As String
-            Dim s As String = String.Format(CultureInfo.InvariantCulture, "EPC {0}, port {1}, RSSI {2}, reads {3}", EPCString, mPort, mRssi, mReadCount)
-            If mTid IsNot Nothing Then s &= ", TID " & mTid
-            Return s
+            Return EPCString
         End Function
 
     End Class

@@ -1,0 +1,102 @@
+Imports Xunit
+
+''' <summary>
+''' The forms that drive the reader through M5eControl, used through their own controls.
+''' </summary>
+Public Class ReaderFormTests
+
+    Private Const OneEpc As String = "E2003412B802011520301A01"
+
+    <Fact>
+    Public Sub DuplicateReadsOneTagAndWritesItsEpc()
+        UseReader(TagLine(OneEpc, "E2003412013CFF0012345601", -50))
+        Using form_ As frmDuplicate = Shown(Of frmDuplicate)()
+            WaitFor(Function() form_.BtnScanForTag.Enabled, "the reader to connect")
+            form_.BtnScanForTag.PerformClick()
+            WaitFor(Function() form_.BtnWriteTag.Enabled, "the tag to be read")
+            Assert.Equal(OneEpc, form_.LblTagID.Text)
+
+            form_.BtnWriteTag.PerformClick()
+            WaitFor(Function() form_.ReaderStatus.Text = "Idle", "the write to end")
+            Assert.Equal("", form_.LblStatus.Text)
+        End Using
+
+        UseReader("# no tags")
+        ReadShows("No tag present")
+        UseReader()
+        ReadShows("More than 1 tag present")
+    End Sub
+
+    Private Shared Sub ReadShows(ByVal message As String)
+        Using form_ As frmDuplicate = Shown(Of frmDuplicate)()
+            WaitFor(Function() form_.BtnScanForTag.Enabled, "the reader to connect")
+            form_.BtnScanForTag.PerformClick()
+            WaitFor(Function() form_.LblStatus.Text = message, message)
+            Assert.False(form_.BtnWriteTag.Enabled)
+            Assert.True(form_.BtnScanForTag.Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MassClearGivesEveryTagANewEpcAndRecordsIt()
+        UseReader()
+        Using db As New TrackingDbServer(), form_ As frmMassTagClear = Shown(Of frmMassTagClear)()
+            form_.PortComboBox.SelectedItem = "A1B2C3D4"
+            form_.ConnectButton.PerformClick()
+            Assert.Equal("Disconnect", form_.ConnectButton.Text)
+            Assert.Equal("1.3.0.100", form_.FirmwareVersionLabel.Text)
+
+            For Each unique As Boolean In {True, False}
+                form_.UniqueEpcCheckBox.Checked = unique
+                form_.MassClearButton.PerformClick()
+                WaitFor(Function() form_.CountLabel.Text = "4", "four verified tags")
+                form_.MassClearButton.PerformClick()
+                WaitFor(Function() form_.MassClearButton.Text = "Start Mass Tag Clear", "the clear to stop")
+
+                Dim rows As List(Of ListViewItem) = form_.TagListView.Items.Cast(Of ListViewItem)().ToList()
+                Assert.Equal(4, rows.Count)
+                Assert.All(rows, Sub(r) Assert.Equal("Verified", r.SubItems(3).Text))
+                Dim epcs As List(Of String) = rows.Select(Function(r) r.SubItems(2).Text).OrderBy(Function(e) e).ToList()
+                If unique Then
+                    Assert.Equal({"0E2000020000000000000001", "0E2000020000000000000002", "0E2000020000000000000003", "0E2000020000000000000004"}, epcs)
+                Else
+                    Assert.All(epcs, Sub(e) Assert.Equal("0E2000020000000000000001", e))
+                End If
+            Next
+            Assert.Equal(8, db.Rows().Length)
+            Assert.Contains("RFIDTID=E2003412013CFF0012345601", db.Rows()(0) & db.Rows()(1) & db.Rows()(2) & db.Rows()(3))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SearchListsTheTagsByRssi()
+        UseReader()
+        Using form_ As frmSearch = Shown(Of frmSearch)()
+            WaitFor(Function() form_.TagListGrid.Rows.Count = 4, "a round of tags")
+            Dim rssi As List(Of String) = form_.TagListGrid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(1).Value)).ToList()
+            Assert.Equal({"-48", "-55", "-61", "-67"}, rssi)
+            Assert.Equal(OneEpc, form_.TagListGrid.Rows(0).Cells(0).Value)
+            Assert.Equal(30D, form_.TxPowerUpDown.Value)
+            form_.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FlashWritesTheImageToOlderFirmware()
+        UseReader()
+        Using form_ As frmFlashFirmware = Shown(Of frmFlashFirmware)()
+            WaitFor(Function() form_.FlashFirmwareButton.Enabled, "older firmware to be found")
+            Dim texts As New List(Of String)
+            AddHandler form_.StatusLabel.TextChanged, Sub() texts.Add(form_.StatusLabel.Text)
+
+            form_.FlashFirmwareButton.PerformClick()
+            Assert.False(form_.FlashFirmwareButton.Enabled)
+            WaitFor(Function() form_.FlashFirmwareButton.Enabled, "the flash to end")
+            Assert.Equal(MercuryAPITest.My.Resources.ReaderStopped, form_.ReaderStatusLabel.Text)
+            Assert.Equal({"FlashingFW = Writing 25%", "FlashingFW = Writing 50%", "FlashingFW = Writing 75%", "FlashingFW = Writing 100%", "FlashingFW = Booted 100%"},
+                         texts.Where(Function(t) t.StartsWith("FlashingFW")).ToArray())
+            form_.Close()
+        End Using
+    End Sub
+
+End Class
