@@ -302,7 +302,8 @@ Public Class M5eControl
     End Sub
 
     ''' <summary>
-    ''' Reads continuously on the worker, reporting each round's tags, until StopReading.
+    ''' Reads continuously on the worker, reporting each round's tags, until StopReading. The
+    ''' forms pass antenna 0: the reads use the antennas set through Antenna.
     ''' </summary>
     Public Sub StartReading(ByVal antenna As Integer)
         If Not IsConnected Then Return

@@ -93,7 +93,7 @@ Public Class frmSearch
                 'Keep the filtered tag selected.
                 If (thisTag.EPCString = mstrTagFilter) Then
                     ' VB compares a Nothing filter as "", so with no filter set only an empty
-                    ' TagID reaches here.
+                    ' EPC reaches here.
                     TagListGrid.Rows(mintNewIndex).Selected = True
                     mblnIsTagView = True
                 Else

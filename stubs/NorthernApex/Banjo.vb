@@ -39,163 +39,70 @@ Namespace NorthernApex.Banjo
     End Sub
   End Class
 
-  ''' <summary>The fields both vendor layouts share (see the file header).</summary>
-  Friend Structure BanjoFields
-    Friend TagUSER As UShort
-    Friend TagTID As UShort
-    Friend TagRES As UShort
-    Friend TagEPC As String
-    Friend ValidUSER As UShort
-    Friend ValidTID As UShort
-    Friend ValidRES As UShort
-    Friend ValidEPC As UShort
+  ''' <summary>
+  ''' The fields both vendor layouts share (see the file header), decoded from the words. The
+  ''' IsValid flags are 1 when that summary is valid, else 0.
+  ''' </summary>
+  Public MustInherit Class BanjoEncoding
+    Inherits EPCEncoding
 
-    Friend Shared Function Decode(words As UInt16()) As BanjoFields
-      Dim f As New BanjoFields()
-      f.ValidUSER = CUShort(EPCBits.GetBits(words, 8, 1))
-      f.ValidTID = CUShort(EPCBits.GetBits(words, 9, 1))
-      f.ValidRES = CUShort(EPCBits.GetBits(words, 10, 1))
-      f.ValidEPC = CUShort(EPCBits.GetBits(words, 11, 1))
-      f.TagUSER = words(1)
-      f.TagTID = words(2)
-      f.TagRES = words(3)
+    Public ReadOnly Property TagUSER As UShort
+    Public ReadOnly Property TagTID As UShort
+    Public ReadOnly Property TagRES As UShort
+    ''' <summary>The EPC part in uppercase hex: 8 digits for EVXA96, 16 for VALVE128.</summary>
+    Public ReadOnly Property TagEPC As String
+    Public ReadOnly Property IsValidUSER As UShort
+    Public ReadOnly Property IsValidTID As UShort
+    Public ReadOnly Property IsValidRES As UShort
+    Public ReadOnly Property IsValidEPC As UShort
+
+    Friend Sub New(bitLength As Integer, words As UInt16())
+      MyBase.New(bitLength, words)
+      IsValidUSER = CUShort(EPCBits.GetBits(words, 8, 1))
+      IsValidTID = CUShort(EPCBits.GetBits(words, 9, 1))
+      IsValidRES = CUShort(EPCBits.GetBits(words, 10, 1))
+      IsValidEPC = CUShort(EPCBits.GetBits(words, 11, 1))
+      TagUSER = words(1)
+      TagTID = words(2)
+      TagRES = words(3)
       Dim epcPart(words.Length - 5) As UInt16
       Array.Copy(words, 4, epcPart, 0, epcPart.Length)
-      f.TagEPC = ArrayEx.AsString(epcPart, "", "")
-      Return f
-    End Function
+      TagEPC = ArrayEx.AsString(epcPart, "", "")
+    End Sub
 
-    Friend Function Describe(name As String, hex As String) As String
+    Public Overrides Function ToString() As String
       Return String.Format("{0}[{1}] USER={2:X4}{3} TID={4:X4}{5} RES={6:X4}{7} EPC={8}{9}",
-                           name, hex, TagUSER, Mark(ValidUSER), TagTID, Mark(ValidTID),
-                           TagRES, Mark(ValidRES), TagEPC, Mark(ValidEPC))
+                           Me.GetType().Name, HexText(), TagUSER, Mark(IsValidUSER), TagTID, Mark(IsValidTID),
+                           TagRES, Mark(IsValidRES), TagEPC, Mark(IsValidEPC))
     End Function
 
     Private Shared Function Mark(valid As UShort) As String
       Return If(valid <> 0, "", "(invalid)")
     End Function
-  End Structure
+  End Class
 
   ''' <summary>The maker's 96-bit tag layout, header &amp;HE5 (see the file header).</summary>
   Public Class EVXA96
-    Inherits EPCEncoding
+    Inherits BanjoEncoding
 
     Friend Const Header As Integer = &HE5
-    Private ReadOnly mF As BanjoFields
 
     ''' <summary>words: 6 words whose header byte is &amp;HE5 (TDS.TryParseEPC checks this).</summary>
     Friend Sub New(words As UInt16())
       MyBase.New(96, words)
-      mF = BanjoFields.Decode(words)
     End Sub
-
-    Public ReadOnly Property TagUSER As UShort
-      Get
-        Return mF.TagUSER
-      End Get
-    End Property
-    Public ReadOnly Property TagTID As UShort
-      Get
-        Return mF.TagTID
-      End Get
-    End Property
-    Public ReadOnly Property TagRES As UShort
-      Get
-        Return mF.TagRES
-      End Get
-    End Property
-    ''' <summary>The EPC part as 8 uppercase hex digits.</summary>
-    Public ReadOnly Property TagEPC As String
-      Get
-        Return mF.TagEPC
-      End Get
-    End Property
-    ''' <summary>1 when the USER summary is valid, else 0.</summary>
-    Public ReadOnly Property IsValidUSER As UShort
-      Get
-        Return mF.ValidUSER
-      End Get
-    End Property
-    Public ReadOnly Property IsValidTID As UShort
-      Get
-        Return mF.ValidTID
-      End Get
-    End Property
-    Public ReadOnly Property IsValidRES As UShort
-      Get
-        Return mF.ValidRES
-      End Get
-    End Property
-    Public ReadOnly Property IsValidEPC As UShort
-      Get
-        Return mF.ValidEPC
-      End Get
-    End Property
-
-    Public Overrides Function ToString() As String
-      Return mF.Describe("EVXA96", HexText())
-    End Function
   End Class
 
   ''' <summary>The maker's 128-bit valve tag layout, header &amp;HE6 (see the file header).</summary>
   Public Class VALVE128
-    Inherits EPCEncoding
+    Inherits BanjoEncoding
 
     Friend Const Header As Integer = &HE6
-    Private ReadOnly mF As BanjoFields
 
     ''' <summary>words: 8 words whose header byte is &amp;HE6 (TDS.TryParseEPC checks this).</summary>
     Friend Sub New(words As UInt16())
       MyBase.New(128, words)
-      mF = BanjoFields.Decode(words)
     End Sub
-
-    Public ReadOnly Property TagUSER As UShort
-      Get
-        Return mF.TagUSER
-      End Get
-    End Property
-    Public ReadOnly Property TagTID As UShort
-      Get
-        Return mF.TagTID
-      End Get
-    End Property
-    Public ReadOnly Property TagRES As UShort
-      Get
-        Return mF.TagRES
-      End Get
-    End Property
-    ''' <summary>The EPC part as 16 uppercase hex digits.</summary>
-    Public ReadOnly Property TagEPC As String
-      Get
-        Return mF.TagEPC
-      End Get
-    End Property
-    ''' <summary>1 when the USER summary is valid, else 0.</summary>
-    Public ReadOnly Property IsValidUSER As UShort
-      Get
-        Return mF.ValidUSER
-      End Get
-    End Property
-    Public ReadOnly Property IsValidTID As UShort
-      Get
-        Return mF.ValidTID
-      End Get
-    End Property
-    Public ReadOnly Property IsValidRES As UShort
-      Get
-        Return mF.ValidRES
-      End Get
-    End Property
-    Public ReadOnly Property IsValidEPC As UShort
-      Get
-        Return mF.ValidEPC
-      End Get
-    End Property
-
-    Public Overrides Function ToString() As String
-      Return mF.Describe("VALVE128", HexText())
-    End Function
   End Class
 
 End Namespace
