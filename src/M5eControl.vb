@@ -424,11 +424,7 @@ Public Class M5eControl
             Dim image As New IO.MemoryStream()
             value.CopyTo(image)
             Dim bytes As Byte() = image.ToArray()
-            StopWork(0)
-            mStopWork = False
-            mWorker = New Thread(Sub() RunGuarded(Sub() Flash(bytes), CtrlState.Stopped))
-            mWorker.IsBackground = True
-            mWorker.Start()
+            RunOnWorker(Sub() Flash(bytes), CtrlState.Stopped)
         End Set
     End Property
 
@@ -468,26 +464,33 @@ Public Class M5eControl
     ''' </summary>
     Private Sub StartWork(ByVal state As CtrlState, ByVal round As Action)
         StopWork(0)
-        mStopWork = False
         SetState(state)
-        mWorker = New Thread(Sub() RunGuarded(Sub()
-                                                  While Not mStopWork
-                                                      round()
-                                                      Thread.Sleep(RoundPause)
-                                                  End While
-                                              End Sub, CtrlState.Idle))
-        mWorker.IsBackground = True
-        mWorker.Start()
+        RunOnWorker(Sub()
+                        While Not mStopWork
+                            round()
+                            Thread.Sleep(RoundPause)
+                        End While
+                    End Sub, CtrlState.Idle)
     End Sub
 
-    Private Sub RunGuarded(ByVal work As Action, ByVal finalState As CtrlState)
-        Try
-            work()
-        Catch ex As Exception
-            NorthernApex.Logger.Log(NorthernApex.Logger.LogLevel.Error, ex)
-            SetState(CtrlState.Faulted)
-        End Try
-        SetState(finalState)
+    ''' <summary>
+    ''' Runs the work on a new worker, once any earlier work has ended, and reports finalState
+    ''' when it is done (Faulted first if it failed).
+    ''' </summary>
+    Private Sub RunOnWorker(ByVal work As Action, ByVal finalState As CtrlState)
+        StopWork(0)
+        mStopWork = False
+        mWorker = New Thread(Sub()
+                                 Try
+                                     work()
+                                 Catch ex As Exception
+                                     NorthernApex.Logger.Log(NorthernApex.Logger.LogLevel.Error, ex)
+                                     SetState(CtrlState.Faulted)
+                                 End Try
+                                 SetState(finalState)
+                             End Sub)
+        mWorker.IsBackground = True
+        mWorker.Start()
     End Sub
 
     Private Sub StopWork(ByVal wait As Integer)
