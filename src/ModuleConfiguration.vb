@@ -34,22 +34,16 @@ Friend Module ModuleConfiguration
         End Set
     End Property
 
-    Public Property KillPassword() As String
+    Public ReadOnly Property KillPassword() As String
         Get
             Return My.Settings.KillPassword
         End Get
-        Set(ByVal value As String)
-            My.Settings.KillPassword = value
-        End Set
     End Property
 
-    Public Property AccessPassword() As String
+    Public ReadOnly Property AccessPassword() As String
         Get
             Return My.Settings.AccessPassword
         End Get
-        Set(ByVal value As String)
-            My.Settings.AccessPassword = value
-        End Set
     End Property
 
 End Module

@@ -11,7 +11,9 @@ Imports System.Collections.Generic
 Imports System.Globalization
 Imports System.IO
 Imports System.Text
+Imports NorthernApex.RFID.EPCglobal.TDS
 Imports NorthernApex.RFID.ThingMagic
+Imports NorthernApex.Utility
 
 Namespace NorthernApex.StandIn
 
@@ -318,15 +320,6 @@ Namespace NorthernApex.StandIn
             Return sb.ToString()
         End Function
 
-        Friend Shared Function WordsToBytes(words As UInt16()) As Byte()
-            Dim b(words.Length * 2 - 1) As Byte
-            For i As Integer = 0 To words.Length - 1
-                b(2 * i) = CByte(words(i) >> 8)
-                b(2 * i + 1) = CByte(words(i) And &HFFUS)
-            Next
-            Return b
-        End Function
-
     End Class
 
     ''' <summary>One simulated reader: what the file says plus its state in this process.</summary>
@@ -409,7 +402,7 @@ Namespace NorthernApex.StandIn
             Dim epc As Byte() = t.EpcBytes()
             Dim key As String = StandInField.ToHex(epc)
             ' Tags read together with their TID stay apart even when they share an EPC.
-            If tid IsNot Nothing Then key &= "/" & StandInField.ToHex(StandInField.WordsToBytes(tid))
+            If tid IsNot Nothing Then key &= "/" & ArrayEx.AsString(tid, "", "")
             If UniqueByAntenna Then key &= "@" & port.ToString(CultureInfo.InvariantCulture)
             Dim e As BufferEntry = Nothing
             For Each x As BufferEntry In Buffer
@@ -475,7 +468,7 @@ Namespace NorthernApex.StandIn
         Public Function EpcBytes() As Byte()
             Dim w(EpcWords - 1) As UInt16
             Array.Copy(EpcMemory, w, w.Length)
-            Return StandInField.WordsToBytes(w)
+            Return New EPCMemory(w.Length * 16, w).ToBytes()
         End Function
 
         ''' <summary>Reads words from a bank; fails (with err) past the end of the bank's memory.</summary>

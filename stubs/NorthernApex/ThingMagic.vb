@@ -10,6 +10,7 @@ Imports System.Collections.Generic
 Imports System.Globalization
 Imports NorthernApex.RFID.ThingMagic.C1G2
 Imports NorthernApex.StandIn
+Imports NorthernApex.Utility
 
 Namespace NorthernApex.RFID.ThingMagic
 
@@ -840,7 +841,7 @@ Namespace NorthernApex.RFID.ThingMagic.C1G2
         Friend Sub New(epc As Byte(), tid As UInt16(), rssi As Integer, port As Integer, readCount As Integer)
             mEpc = CType(epc.Clone(), Byte())
             If tid IsNot Nothing Then
-                mTid = StandInField.ToHex(StandInField.WordsToBytes(tid))
+                mTid = ArrayEx.AsString(tid, "", "")
                 mTidBits = tid.Length * 16
             End If
             mRssi = rssi
