@@ -2,7 +2,8 @@
 ' its field). It is a small simulation, not a driver: the text file named by the environment
 ' variable READER_STANDIN describes the attached reader(s) and tags; the format is documented
 ' at the top of stubs/reader-standin.txt. The file is read lazily, once per path, and all state
-' (EPC writes, kills, baud rate, tag buffer, loaded firmware) lives in memory for the process.
+' (EPC writes, kills, baud rate, tag buffer, loaded firmware) lives in memory for the process;
+' when the file changes, the next operation takes the readers' tag lines from it again.
 Option Strict On
 Option Explicit On
 
@@ -30,6 +31,8 @@ Namespace NorthernApex.StandIn
         Public ReadOnly Readers As New List(Of StandInReader)()
         ''' <summary>Nothing when the file loaded; otherwise why nothing is attached.</summary>
         Public LoadError As String
+        ''' <summary>The file's content the tag lines were last taken from.</summary>
+        Private mText As String
 
         Private Sub New(path As String)
             FilePath = path
@@ -54,7 +57,7 @@ Namespace NorthernApex.StandIn
                     Return bad
                 End Try
                 Dim f As StandInField = Nothing
-                If sLoaded.TryGetValue(full, f) Then Return f
+                If sLoaded.TryGetValue(full, f) Then f.Refresh() : Return f
                 f = Load(full)
                 If f.LoadError Is Nothing Then
                     sLoaded(full) = f
@@ -64,6 +67,28 @@ Namespace NorthernApex.StandIn
                 Return f
             End SyncLock
         End Function
+
+        ''' <summary>
+        ''' When the file changed, each reader (matched by serial number or port) takes its tag
+        ''' lines from it; a file that no longer loads leaves the field as it was.
+        ''' </summary>
+        Public Sub Refresh()
+            SyncLock sLock
+                Dim text As String = Nothing
+                Try
+                    text = File.ReadAllText(FilePath)
+                Catch
+                End Try
+                If text = mText Then Return
+                Dim fresh As StandInField = Load(FilePath)
+                If fresh.LoadError IsNot Nothing Then ReportOnce(fresh) : Return
+                mText = fresh.mText
+                For Each r As StandInReader In Readers
+                    Dim match As StandInReader = If(fresh.FindBySerial(r.Serial), fresh.FindByPort(r.Port))
+                    r.TakeTags(If(match Is Nothing, New List(Of StandInTag)(), match.Tags))
+                Next
+            End SyncLock
+        End Sub
 
         Private Shared Sub ReportOnce(f As StandInField)
             If sReported.Add(f.FilePath & ChrW(0) & f.LoadError) Then
@@ -108,7 +133,8 @@ Namespace NorthernApex.StandIn
             Dim f As New StandInField(path)
             Dim lines As String()
             Try
-                lines = File.ReadAllLines(path)
+                f.mText = File.ReadAllText(path)
+                lines = f.mText.Split({ControlChars.CrLf, ControlChars.Lf, ControlChars.Cr}, StringSplitOptions.None)
             Catch ex As Exception
                 f.LoadError = path & ": cannot read the reader file (" & ex.Message & ")"
                 Return f
@@ -126,7 +152,7 @@ Namespace NorthernApex.StandIn
                 Select Case kind.ToLowerInvariant()
                     Case "reader"
                         current = ParseReader(fields, f, err)
-                        If current IsNot Nothing Then f.Readers.Add(current)
+                        If current IsNot Nothing Then f.Readers.Add(current) : current.Field = f
                     Case "tag"
                         If current Is Nothing Then
                             err = "a tag line must follow the reader line it belongs to"
@@ -346,8 +372,11 @@ Namespace NorthernApex.StandIn
         Public ReadOnly Ports As New List(Of Integer)()
         Public MinPower As Integer
         Public MaxPower As Integer
-        ''' <summary>The tags in the field, in file order. Killed tags are removed.</summary>
+        ''' <summary>The tags the file lists, in file order. Killed tags stay out of the field.</summary>
         Public ReadOnly Tags As New List(Of StandInTag)()
+        ''' <summary>Every tag with a TID that has been listed, by TID, as it was last left.</summary>
+        Private ReadOnly mSeen As New Dictionary(Of String, StandInTag)(StringComparer.Ordinal)
+        Public Field As StandInField
 
         ' State changed by operations (guarded by SyncLock on the reader).
         Public CurrentBaud As Integer
@@ -392,10 +421,25 @@ Namespace NorthernApex.StandIn
         Public Function TagsOn(ports As List(Of Integer)) As List(Of StandInTag)
             Dim l As New List(Of StandInTag)()
             For Each t As StandInTag In Tags
-                If ports.Contains(t.Antenna) Then l.Add(t)
+                If ports.Contains(t.Antenna) AndAlso Not t.Killed Then l.Add(t)
             Next
             Return l
         End Function
+
+        ''' <summary>Lists the file's tags now: a tag seen before (same TID) comes back as it was left, at its new place.</summary>
+        Public Sub TakeTags(listed As List(Of StandInTag))
+            SyncLock Me
+                For Each t As StandInTag In Tags
+                    If t.Tid.Length > 0 Then mSeen(StandInField.ToHex(t.Tid)) = t
+                Next
+                Tags.Clear()
+                For Each t As StandInTag In listed
+                    Dim before As StandInTag = Nothing
+                    If mSeen.TryGetValue(StandInField.ToHex(t.Tid), before) Then before.Antenna = t.Antenna : before.Rssi = t.Rssi : t = before
+                    Tags.Add(t)
+                Next
+            End SyncLock
+        End Sub
 
         ''' <summary>Records one sighting of a tag in the tag buffer (tid: words read from the TID bank, or Nothing).</summary>
         Public Sub Record(t As StandInTag, port As Integer, tid As UInt16())
@@ -450,6 +494,7 @@ Namespace NorthernApex.StandIn
         Public Antenna As Integer
         Public KillPassword As UInteger
         Public AccessPassword As UInteger
+        Public Killed As Boolean
 
         Public ReadOnly Property EpcWords As Integer
             Get

@@ -275,7 +275,7 @@ Namespace NorthernApex.RFID.ThingMagic
 
         ''' <summary>The open reader, or Nothing after recording that the link is closed.</summary>
         Private Function Device(op As String) As StandInReader
-            If mDevice Is Nothing Then Fail(op, "not connected")
+            If mDevice Is Nothing Then Fail(op, "not connected") Else mDevice.Field.Refresh()
             Return mDevice
         End Function
 
@@ -783,7 +783,7 @@ Namespace NorthernApex.RFID.ThingMagic
                 For Each t As StandInTag In matched
                     If pwd <> 0UI AndAlso t.KillPassword = pwd Then
                         killed.Add(StandInField.ToHex(t.EpcBytes()))
-                        r.Tags.Remove(t)
+                        t.Killed = True
                     Else
                         refused += 1
                     End If

@@ -1,3 +1,5 @@
+Imports NorthernApex.RFID.ThingMagic
+Imports NorthernApex.RFID.ThingMagic.C1G2
 Imports Xunit
 
 ''' <summary>
@@ -9,17 +11,32 @@ Public Class ReaderFormTests
 
     <Fact>
     Public Sub DuplicateReadsOneTagAndWritesItsEpc()
-        UseReader(TagLine(OneEpc, "E2003412013CFF0012345601", -50))
+        Dim file_ As String = UseReader(TagLine(OneEpc, "E2003412013CFF0012345601", -50))
         Using form_ As frmDuplicate = Shown(Of frmDuplicate)()
             WaitFor(Function() form_.BtnScanForTag.Enabled, "the reader to connect")
             form_.BtnScanForTag.PerformClick()
             WaitFor(Function() form_.BtnWriteTag.Enabled, "the tag to be read")
             Assert.Equal(OneEpc, form_.LblTagID.Text)
 
+            ' Tag A leaves the field and tag B takes its place.
+            IO.File.WriteAllText(file_, IO.File.ReadAllText(file_).Replace(TagLine(OneEpc, "E2003412013CFF0012345601", -50), TagLine("300833B2DDD9014000000007", "E28011052000736A0B4C0913", -50)))
             form_.BtnWriteTag.PerformClick()
             WaitFor(Function() form_.ReaderStatus.Text = "Idle", "the write to end")
             Assert.Equal("", form_.LblStatus.Text)
+            form_.Close()
         End Using
+
+        Dim reader As MercuryComm = MercuryFactory.CreateModule
+        reader.BaudRate = 115200
+        Assert.True(reader.Connect("COM7"), reader.ReaderStatus)
+        Dim count As Byte
+        Dim tags As List(Of RFIDTag) = Nothing
+        reader.ClearTagBuffer()
+        reader.ReadTagData(AntennaSelection.Antenna1, MemoryBank.TID, 0, 6, 500, count)
+        reader.ReadTagCache(MetaDataFlags.ALL, tags)
+        reader.Disconnect()
+        Assert.Equal("E28011052000736A0B4C0913", tags.Single().TID)
+        Assert.Equal(OneEpc, tags.Single().EPCString)
 
         UseReader("# no tags")
         ReadShows("No tag present")
