@@ -11,7 +11,8 @@ Public Class ReaderFormTests
 
     <Fact>
     Public Sub DuplicateReadsOneTagAndWritesItsEpc()
-        Dim file_ As String = UseReader(TagLine(OneEpc, "E2003412013CFF0012345601", -50))
+        Dim tagA As String = TagLine(OneEpc, "E2003412013CFF0012345601", -50)
+        Dim file_ As String = UseReader(tagA)
         Using form_ As frmDuplicate = Shown(Of frmDuplicate)()
             WaitFor(Function() form_.BtnScanForTag.Enabled, "the reader to connect")
             form_.BtnScanForTag.PerformClick()
@@ -19,7 +20,7 @@ Public Class ReaderFormTests
             Assert.Equal(OneEpc, form_.LblTagID.Text)
 
             ' Tag A leaves the field and tag B takes its place.
-            IO.File.WriteAllText(file_, IO.File.ReadAllText(file_).Replace(TagLine(OneEpc, "E2003412013CFF0012345601", -50), TagLine("300833B2DDD9014000000007", "E28011052000736A0B4C0913", -50)))
+            IO.File.WriteAllText(file_, IO.File.ReadAllText(file_).Replace(tagA, TagLine("300833B2DDD9014000000007", "E28011052000736A0B4C0913", -50)))
             form_.BtnWriteTag.PerformClick()
             WaitFor(Function() form_.ReaderStatus.Text = "Idle", "the write to end")
             Assert.Equal("", form_.LblStatus.Text)
