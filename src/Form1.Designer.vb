@@ -173,7 +173,7 @@ Partial Class Form1
         Me.Label5.Name = "Label5"
         Me.Label5.Size = New System.Drawing.Size(160, 16)
         Me.Label5.TabIndex = 10
-        Me.Label5.Text = "App. FW Version:"
+        Me.Label5.Text = "App. FW Build Date: "
         '
         'Label4
         '
@@ -183,7 +183,7 @@ Partial Class Form1
         Me.Label4.Name = "Label4"
         Me.Label4.Size = New System.Drawing.Size(160, 16)
         Me.Label4.TabIndex = 9
-        Me.Label4.Text = "App. FW Build Date: "
+        Me.Label4.Text = "App. FW Version:"
         '
         'Label3
         '

@@ -285,11 +285,12 @@ Public Class Form1
         Dim f As SelectFilter = New SelectFilter(SelectContents.DESELECTED, False, False, UInt32.MaxValue, UInt16.MinValue, lEPC)
         lNewEPC = ArrayUtility.FromUInt16("00000000")
 
-        ' The kill is attempted only after the EPC write succeeds, and the same filter is used for
-        ' both steps. Results are only logged.
+        ' The kill is attempted only after the EPC write succeeds. The write zeroes the EPC's first
+        ' words, so the kill's filter is built from the EPC as written. Results are only logged.
         If mReader.WriteTag(0, MemoryBank.EPC, 2, f, lNewEPC, 500) Then
 
-            If mReader.KillTag(KillPass, f) Then
+            Array.Clear(lEPC, 0, lNewEPC.Length * 2)
+            If mReader.KillTag(KillPass, New SelectFilter(SelectContents.DESELECTED, False, False, UInt32.MaxValue, UInt16.MinValue, lEPC)) Then
 
                 NorthernApex.Logger.Log(NorthernApex.Logger.LogLevel.Info, "Tag was killed")
             Else

@@ -81,7 +81,7 @@ Namespace NorthernApex.RFID.ThingMagic
         ''' <param name="invert">True selects the tags that do not match.</param>
         ''' <param name="truncate">Gen2 truncated replies; the stand-in refuses filters that ask for them.</param>
         ''' <param name="address">First bit compared, counted from the start of the EPC (or TID); UInt32.MaxValue means 0.</param>
-        ''' <param name="bitLength">Number of bits compared; 0 compares nothing, so every tag matches.</param>
+        ''' <param name="bitLength">Number of bits compared; 0 compares the whole mask.</param>
         ''' <param name="mask">The bits compared with, most significant bit of byte 0 first.</param>
         Public Sub New(contents As SelectContents, invert As Boolean, truncate As Boolean, address As UInt32, bitLength As UInt16, mask As Byte())
             mContents = contents
@@ -138,11 +138,12 @@ Namespace NorthernApex.RFID.ThingMagic
         Friend Function Matches(t As StandInTag) As Boolean
             Dim memory As Byte() = If(mContents = SelectContents.TID, t.Tid, t.EpcBytes())
             Dim start As Long = If(mAddress = UInt32.MaxValue, 0L, CLng(mAddress))
+            Dim bits As Integer = If(mBitLength = 0, mMask.Length * 8, CInt(mBitLength))
             Dim same As Boolean = True
-            If start + mBitLength > memory.Length * 8L Then
+            If start + bits > memory.Length * 8L Then
                 same = False
             Else
-                For i As Integer = 0 To mBitLength - 1
+                For i As Integer = 0 To bits - 1
                     If Bit(mMask, i) <> Bit(memory, CInt(start + i)) Then same = False : Exit For
                 Next
             End If
