@@ -108,7 +108,7 @@ Public Class MassTagWriteManager
         ' Every field except the serial carries over, so each call advances the serial by one.
         Dim g96 As GRAI96 = CType(epcMem, GRAI96)
 
-        epcMem = SerialisedGlobalTradeItemNumber96.FromFields(g96.Filter, g96.Partition, g96.CompanyPrefix, _
+        epcMem = GRAI96.FromFields(g96.Filter, g96.Partition, g96.CompanyPrefix, _
                                                              g96.IndividualAssetReference, CType(g96.SerialNumber + 1, UInt64))
 
         Return CType(epcMem, GRAI96)

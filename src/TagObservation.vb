@@ -238,7 +238,9 @@ Public Class TagObservation
 		ret.IdentKey = Me.IdentKey
 		ret.ObservationDate = Me.ObservationDate
 		ret.mEPCData = Me.mEPCData
+		ret.mTagId = Me.mTagId
 		ret.RFIDTID = Me.RFIDTID
+		ret.Antenna = Me.Antenna
 		ret.StationName = Me.StationName
 		ret.ObsType = Me.ObsType
 		ret.ErrorCode = Me.ErrorCode

@@ -185,32 +185,16 @@ Namespace NorthernApex.RFID.EPCglobal.TDS
       End Get
     End Property
 
-    ''' <summary>Tag URI, e.g. urn:epc:tag:grai-96:1.0614141.12345.5678</summary>
-    Public Overrides Function ToString() As String
-      Dim cpDigits As Integer = CompanyPrefixDigits(mPartition)
-      Dim assetDigits As Integer = 12 - cpDigits
-      Dim asset As String = If(assetDigits = 0, "", mAssetType.ToString().PadLeft(assetDigits, "0"c))
-      Return String.Format("urn:epc:tag:grai-96:{0}.{1}.{2}.{3}", mFilter,
-                           mCompanyPrefix.ToString().PadLeft(cpDigits, "0"c), asset, mSerial)
-    End Function
-  End Class
-
-  Public NotInheritable Class SerialisedGlobalTradeItemNumber96
-    Private Sub New()
-    End Sub
-
     ''' <summary>
-    ''' Encodes the fields into 96 bits under the GRAI-96 header &amp;H33. The class carries the
-    ''' SGTIN-96 name, but its one caller (MassTagWriteManager.GetNextGRAI96) passes GRAI-96 fields
-    ''' and converts the result back to GRAI96; the two layouts differ only in the header, so
-    ''' GRAI-96 is what is written. Throws ArgumentOutOfRangeException for a field that does not fit.
+    ''' Encodes the fields into 96 bits under the GRAI-96 header &amp;H33. Throws
+    ''' ArgumentOutOfRangeException for a field that does not fit.
     ''' </summary>
     Public Shared Function FromFields(filter As Byte, partition As Byte, companyPrefix As UInt64,
                                       individualAssetReference As UInt64, serial As UInt64) As EPCMemory
       If filter > 7 Then Throw New ArgumentOutOfRangeException("filter", filter, "Filter is 3 bits (0-7).")
       If partition > 6 Then Throw New ArgumentOutOfRangeException("partition", partition, "Partition is 0-6.")
-      Dim cpBits As Integer = GRAI96.CompanyPrefixBits(partition)
-      Dim arBits As Integer = GRAI96.AssetTypeBits(partition)
+      Dim cpBits As Integer = CompanyPrefixBits(partition)
+      Dim arBits As Integer = AssetTypeBits(partition)
       If companyPrefix >= (1UL << cpBits) Then
         Throw New ArgumentOutOfRangeException("companyPrefix", companyPrefix, String.Format("Partition {0} allows {1} bits.", partition, cpBits))
       End If
@@ -221,13 +205,22 @@ Namespace NorthernApex.RFID.EPCglobal.TDS
         Throw New ArgumentOutOfRangeException("serial", serial, "Serial is 38 bits.")
       End If
       Dim w(5) As UInt16
-      EPCBits.SetBits(w, 0, 8, CULng(GRAI96.Header))
+      EPCBits.SetBits(w, 0, 8, CULng(Header))
       EPCBits.SetBits(w, 8, 3, filter)
       EPCBits.SetBits(w, 11, 3, partition)
       EPCBits.SetBits(w, 14, cpBits, companyPrefix)
       EPCBits.SetBits(w, 14 + cpBits, arBits, individualAssetReference)
       EPCBits.SetBits(w, 58, 38, serial)
       Return New EPCMemory(96, w)
+    End Function
+
+    ''' <summary>Tag URI, e.g. urn:epc:tag:grai-96:1.0614141.12345.5678</summary>
+    Public Overrides Function ToString() As String
+      Dim cpDigits As Integer = CompanyPrefixDigits(mPartition)
+      Dim assetDigits As Integer = 12 - cpDigits
+      Dim asset As String = If(assetDigits = 0, "", mAssetType.ToString().PadLeft(assetDigits, "0"c))
+      Return String.Format("urn:epc:tag:grai-96:{0}.{1}.{2}.{3}", mFilter,
+                           mCompanyPrefix.ToString().PadLeft(cpDigits, "0"c), asset, mSerial)
     End Function
   End Class
 

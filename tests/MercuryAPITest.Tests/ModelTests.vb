@@ -48,6 +48,11 @@ Public Class ModelTests
         Assert.Equal(obs.ToString(), back.ToString())
         Assert.NotNull(back.EVXTag)
         Assert.Equal(TagObservation.ObservationType.TagVerified, back.ObsType)
+
+        obs.Antenna = 2
+        Dim copy As TagObservation = obs.Clone()
+        Assert.NotNull(copy.EVXTag)
+        Assert.Equal(2, copy.Antenna)
     End Sub
 
     <Fact>
@@ -88,7 +93,9 @@ Public Class ModelTests
         Assert.Equal(New UInt16() {&HE20, &H2, 0, 0, 0, 2}, unique.GetNextTagId())
         Assert.Equal(New UInt16() {&H30, &H5E, &HD2, &H60, &H93, &HFD}, unique.GetNextEPCMem().Words)
         Dim serial As UInt64 = unique.GetNextGRAI96().SerialNumber
-        Assert.Equal(serial + 1UL, unique.GetNextGRAI96().SerialNumber)
+        Dim next_ As NorthernApex.RFID.EPCglobal.TDS.GRAI96 = unique.GetNextGRAI96()
+        Assert.Equal(serial + 1UL, next_.SerialNumber)
+        Assert.StartsWith("33", NorthernApex.RFID.EPCglobal.TDS.ToHex(next_))
     End Sub
 
     <Fact>
