@@ -115,9 +115,9 @@ Public Class frmDuplicate
                 End If
             Next
         End If
-        ' Polling stops on the first tick that lists no matching reader, and only OnLoad turns it
-        ' back on.
-        If Not foundReader Then
+        ' Polling goes on until a matching reader has been opened, so a reader plugged in later is
+        ' found, and an open reader is not opened again on every tick.
+        If foundReader AndAlso Me.mC1G2Only Then
             Me.TmrFindReader.Enabled = False
         End If
     End Sub

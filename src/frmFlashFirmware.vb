@@ -202,7 +202,7 @@ Public Class frmFlashFirmware
             End If
         Catch objException As Exception
             Logger.Log(LogLevel.LEVEL_FATAL, My.Resources.ConnectionStatusChangeException, objException.ToString)
-            System.Diagnostics.Debugger.Break()
+            If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
         End Try
     End Sub
 
@@ -284,7 +284,7 @@ Public Class frmFlashFirmware
             End If
         Catch objException As Exception
             Logger.Log(LogLevel.LEVEL_FATAL, My.Resources.ReaderInfoChangeException, objException.ToString)
-            System.Diagnostics.Debugger.Break()
+            If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
         End Try
     End Sub
 
@@ -311,7 +311,7 @@ Public Class frmFlashFirmware
 
         Catch objException As Exception
             Logger.Log(LogLevel.LEVEL_FATAL, My.Resources.StausChangeException, objException.ToString)
-            System.Diagnostics.Debugger.Break()
+            If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
 
         End Try
 

@@ -69,9 +69,9 @@ Partial Public Class frmInitialize
         'Initialize form controls
         AutoConnectCheckBox.Checked = ModuleConfiguration.AutoDetect
         ' LoadDeviceList must run first so the items exist. FindString matches by case-insensitive
-        ' prefix and returns -1 when nothing matches, which clears the selection LoadDeviceList
-        ' made.
-        PortComboBox.SelectedIndex = PortComboBox.FindString(ModuleConfiguration.LastSerialNumber)
+        ' prefix and returns -1 when nothing matches; then the selection LoadDeviceList made stays.
+        Dim lastIndex As Integer = PortComboBox.FindString(ModuleConfiguration.LastSerialNumber)
+        If lastIndex <> -1 Then PortComboBox.SelectedIndex = lastIndex
 
         ' Read power is stored in hundredths, so 3000 shows as 30.00. NumericUpDown throws if the
         ' value falls outside its Minimum and Maximum.
@@ -217,9 +217,9 @@ Partial Public Class frmInitialize
 
                 Else
 
-                    ' Only the caption changes here. The controls are reset by
-                    ' SetConnectedState(False) in HandleConnectClick.
+                    ' A link that drops on its own resets the controls as a disconnect click does.
                     CaptionLabel.Text = "Disconnected"
+                    SetConnectedState(False)
 
                 End If
             End If

@@ -150,7 +150,7 @@ Partial Public Class frmInitialize
         If Reader.IsReading Then
             Reader.StopReading(0)
         Else
-            Reader.Connect()
+            Reader.Disconnect(0)
         End If
     End Sub
 
@@ -161,16 +161,16 @@ Partial Public Class frmInitialize
         Dim dataLength As Integer = 2
         Dim mask As String
 
-        ' Only digits and uppercase X survive, so hex letters A-F, lowercase x and separators are
-        ' all removed from the mask.
-        mask = Regex.Replace(DataMaskBox.Text, "[^0-9X]", "")
+        ' Only uppercase hex digits, X and the brackets of the [X] placeholder survive, so
+        ' lowercase letters and separators are removed from the mask.
+        mask = Regex.Replace(DataMaskBox.Text, "[^0-9A-FX\[\]]", "")
         If EnableCheckBox.Checked Then
             dataLength = 4
         End If
 
         ' Pads the input on the left to dataLength * 2 characters: "5A" becomes "005A", or
         ' "0000005A" when the box is checked. Longer input is not truncated.
-        _epcValue = Regex.Replace(EpcTextBox.Text, "[^0-9X]", "").PadLeft(dataLength * 2, "0"c)
+        _epcValue = Regex.Replace(EpcTextBox.Text, "[^0-9A-FX]", "").PadLeft(dataLength * 2, "0"c)
 
         _epcValue = mask.Replace("[X]", _epcValue)
 

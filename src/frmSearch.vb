@@ -18,6 +18,7 @@ Public Class frmSearch
     Protected Overrides Sub OnFormClosing(ByVal e As System.Windows.Forms.FormClosingEventArgs)
         MyBase.OnFormClosing(e)
         If (thisReader IsNot Nothing) Then thisReader.StopReading()
+        DisconnectReader()
     End Sub
 
     Private Sub ConnectReader()
@@ -131,9 +132,9 @@ Public Class frmSearch
     Private Sub SetReaderStatus(ByVal blnConnected As Boolean)
         Dim strText As String = Nothing
         If String.IsNullOrWhiteSpace(mstrConnectionString) Then
-            strText = "Connecting Reader"
+            strText = If(blnConnected, "Reader Connected", "Connecting Reader")
         Else
-            strText = mstrConnectionString & If(blnConnected, "Reader Connecting..", "Reader not Connected")
+            strText = mstrConnectionString & If(blnConnected, "Reader Connected", "Reader not Connected")
         End If
         ReaderStatusLabel.Text = strText
         ReaderStatusLabel.ForeColor = If(blnConnected, Color.White, Color.Black)
@@ -153,9 +154,10 @@ Public Class frmSearch
     End Sub
 
     ''' <summary>
-    ''' This also fires for selection changes made in code, such as those in Reader_TagsRead.
+    ''' Only a click clears the filter, not the selection changes made in code, such as those in
+    ''' Reader_TagsRead. A double-click clicks first, then sets the filter again.
     ''' </summary>
-    Private Sub TagListGrid_SelectionChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TagListGrid.SelectionChanged
+    Private Sub TagListGrid_SelectionChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TagListGrid.CellClick
         'If they click something, they want to see it.
         mstrTagFilter = Nothing
     End Sub

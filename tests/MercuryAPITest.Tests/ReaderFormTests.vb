@@ -12,8 +12,12 @@ Public Class ReaderFormTests
     <Fact>
     Public Sub DuplicateReadsOneTagAndWritesItsEpc()
         Dim tagA As String = TagLine(OneEpc, "E2003412013CFF0012345601", -50)
-        Dim file_ As String = UseReader(tagA)
+        NoReader()
         Using form_ As frmDuplicate = Shown(Of frmDuplicate)()
+            ' The reader is plugged in after a poll that found none.
+            Dim plugged As DateTime = DateTime.Now.AddMilliseconds(1500)
+            WaitFor(Function() DateTime.Now > plugged, "a poll without a reader")
+            Dim file_ As String = UseReader(tagA)
             WaitFor(Function() form_.BtnScanForTag.Enabled, "the reader to connect")
             form_.BtnScanForTag.PerformClick()
             WaitFor(Function() form_.BtnWriteTag.Enabled, "the tag to be read")
@@ -95,7 +99,20 @@ Public Class ReaderFormTests
             Assert.Equal({"-48", "-55", "-61", "-67"}, rssi)
             Assert.Equal(OneEpc, form_.TagListGrid.Rows(0).Cells(0).Value)
             Assert.Equal(30D, form_.TxPowerUpDown.Value)
+
+            ' A double-clicked tag stays selected through the following rounds.
+            Dim chosen As Object = form_.TagListGrid.Rows(1).Cells(0).Value
+            GetType(DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(form_.TagListGrid, New Object() {New DataGridViewCellEventArgs(0, 1)})
+            Dim later As DateTime = DateTime.Now.AddMilliseconds(1000)
+            WaitFor(Function() DateTime.Now > later, "several rounds")
+            Assert.Equal({chosen}, form_.TagListGrid.SelectedRows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells(0).Value))
             form_.Close()
+        End Using
+
+        ' Closing the form let go of the reader.
+        Using manager As New M5eControl()
+            manager.Connect("COM7")
+            Assert.True(manager.IsConnected)
         End Using
     End Sub
 
