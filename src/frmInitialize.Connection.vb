@@ -136,11 +136,11 @@ Partial Public Class frmInitialize
     Private Sub SetConnectedState(ByVal bConnected As Boolean)
 
         If Not bConnected Then
-            ScanButton.Text = "Connect"
+            ConnectButton.Text = "Connect"
             DescriptionLabel.Text = ""
         End If
-        ConnectButton.Enabled = bConnected
-        FifthButton.Enabled = bConnected
+        ReadButton.Enabled = bConnected
+        WriteEpcButton.Enabled = bConnected
         TenthButton.Enabled = bConnected
         ' The port and this button stay locked while connected, so the target cannot change during
         ' a session.
@@ -152,13 +152,13 @@ Partial Public Class frmInitialize
     ''' <summary>
     ''' Try to connect to ThingMagic using values from form controls.
     ''' </summary>
-    Private Sub HandleConnectClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ScanButton.Click
+    Private Sub HandleConnectClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ConnectButton.Click
 
         If Reader.IsConnected Then
             ' If the disconnect fails, the controls are left in their connected state.
             If Reader.Disconnect(1000) Then
                 _featureEnabled = False
-                ScanButton.Text = "Connect"
+                ConnectButton.Text = "Connect"
                 SetConnectedState(False)
             Else
                 CaptionLabel.Text = "Disconnect failed"
@@ -211,7 +211,7 @@ Partial Public Class frmInitialize
                     CaptionLabel.Text = "Connected"
                     _featureEnabled = False
 
-                    ScanButton.Text = "Disconnect"
+                    ConnectButton.Text = "Disconnect"
 
                     SetConnectedState(True)
 

@@ -13,7 +13,7 @@ Partial Class frmInitialize
     Friend WithEvents SeventhStatusLabel As System.Windows.Forms.ToolStripStatusLabel
     Friend WithEvents DetailLabel As System.Windows.Forms.Label
     Friend WithEvents DescriptionLabel As System.Windows.Forms.Label
-    Friend WithEvents ConnectButton As System.Windows.Forms.Button
+    Friend WithEvents ReadButton As System.Windows.Forms.Button
     Friend WithEvents TagListBox As System.Windows.Forms.ListBox
     Friend WithEvents PollTimer As System.Windows.Forms.Timer
     Friend WithEvents SecondaryButton As System.Windows.Forms.Button
@@ -21,16 +21,16 @@ Partial Class frmInitialize
     Friend WithEvents NoteLabel As System.Windows.Forms.Label
     Friend WithEvents PowerUpDown As System.Windows.Forms.NumericUpDown
     Friend WithEvents PortComboBox As System.Windows.Forms.ComboBox
-    Friend WithEvents ScanButton As System.Windows.Forms.Button
+    Friend WithEvents ConnectButton As System.Windows.Forms.Button
     Friend WithEvents QuaternaryButton As System.Windows.Forms.Button
     Friend WithEvents EpcTextBox As System.Windows.Forms.MaskedTextBox
-    Friend WithEvents FifthButton As System.Windows.Forms.Button
+    Friend WithEvents WriteEpcButton As System.Windows.Forms.Button
     Friend WithEvents CaptionLabel As System.Windows.Forms.Label
     Friend WithEvents SixthButton As System.Windows.Forms.Button
     Friend WithEvents SeventhButton As System.Windows.Forms.Button
     Friend WithEvents ProgressLabel As System.Windows.Forms.Label
-    Friend WithEvents ErrorLabel As System.Windows.Forms.Label
-    Friend WithEvents EighthButton As System.Windows.Forms.Button
+    Friend WithEvents ChipIdLabel As System.Windows.Forms.Label
+    Friend WithEvents StopButton As System.Windows.Forms.Button
     Friend WithEvents EnableCheckBox As System.Windows.Forms.CheckBox
     Friend WithEvents NinthButton As System.Windows.Forms.Button
     Friend WithEvents TenthButton As System.Windows.Forms.Button

@@ -37,7 +37,7 @@ Partial Public Class frmInitialize
         End If
 
         ' Shown as uppercase hex without padding, so 255 appears as "FF".
-        ErrorLabel.Text = NewChipId.ToString("X")
+        ChipIdLabel.Text = NewChipId.ToString("X")
 
     End Sub
 
@@ -102,9 +102,9 @@ Partial Public Class frmInitialize
                 Case M5eControl.CtrlState.Idle
                     CaptionLabel.Text = "Idle"
 
-                    ConnectButton.Text = "Start"
+                    ReadButton.Text = "Start"
 
-                    FifthButton.Enabled = True
+                    WriteEpcButton.Enabled = True
 
                 Case M5eControl.CtrlState.Faulted
                     CaptionLabel.Text = "Reader Faulted *$*"
@@ -122,7 +122,7 @@ Partial Public Class frmInitialize
                 Case M5eControl.CtrlState.Gen2AutoInventory
                     CaptionLabel.Text = "Automatic Gen2 Inventory in progress"
 
-                    ConnectButton.Text = "Stop"
+                    ReadButton.Text = "Stop"
 
                 Case M5eControl.CtrlState.Gen2WriteEPC
                     CaptionLabel.Text = "Writing Gen2 EPC to tag"
@@ -138,7 +138,7 @@ Partial Public Class frmInitialize
     ''' <summary>
     ''' When not connected, this click only connects, and a second click starts reading.
     ''' </summary>
-    Private Sub OnReadButtonClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ConnectButton.Click
+    Private Sub OnReadButtonClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ReadButton.Click
         If Reader.IsConnected Then
             Reader.StartReading(0)
         Else
@@ -146,7 +146,7 @@ Partial Public Class frmInitialize
         End If
     End Sub
 
-    Private Sub OnStopButtonClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles EighthButton.Click
+    Private Sub OnStopButtonClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles StopButton.Click
         If Reader.IsReading Then
             Reader.StopReading(0)
         Else
@@ -154,7 +154,7 @@ Partial Public Class frmInitialize
         End If
     End Sub
 
-    Private Sub OnWriteEpcClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FifthButton.Click
+    Private Sub OnWriteEpcClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles WriteEpcButton.Click
         Dim address As EPCMemory
         ' Two by default and four when EnableCheckBox is checked. The padded width is twice this
         ' value.

@@ -20,7 +20,7 @@ Partial Class frmInitialize
         Me.SeventhStatusLabel = New System.Windows.Forms.ToolStripStatusLabel()
         Me.DetailLabel = New System.Windows.Forms.Label()
         Me.DescriptionLabel = New System.Windows.Forms.Label()
-        Me.ConnectButton = New System.Windows.Forms.Button()
+        Me.ReadButton = New System.Windows.Forms.Button()
         Me.TagListBox = New System.Windows.Forms.ListBox()
         Me.PollTimer = New System.Windows.Forms.Timer(Me._components)
         Me.SecondaryButton = New System.Windows.Forms.Button()
@@ -28,16 +28,16 @@ Partial Class frmInitialize
         Me.NoteLabel = New System.Windows.Forms.Label()
         Me.PowerUpDown = New System.Windows.Forms.NumericUpDown()
         Me.PortComboBox = New System.Windows.Forms.ComboBox()
-        Me.ScanButton = New System.Windows.Forms.Button()
+        Me.ConnectButton = New System.Windows.Forms.Button()
         Me.QuaternaryButton = New System.Windows.Forms.Button()
         Me.EpcTextBox = New System.Windows.Forms.MaskedTextBox()
-        Me.FifthButton = New System.Windows.Forms.Button()
+        Me.WriteEpcButton = New System.Windows.Forms.Button()
         Me.CaptionLabel = New System.Windows.Forms.Label()
         Me.SixthButton = New System.Windows.Forms.Button()
         Me.SeventhButton = New System.Windows.Forms.Button()
         Me.ProgressLabel = New System.Windows.Forms.Label()
-        Me.ErrorLabel = New System.Windows.Forms.Label()
-        Me.EighthButton = New System.Windows.Forms.Button()
+        Me.ChipIdLabel = New System.Windows.Forms.Label()
+        Me.StopButton = New System.Windows.Forms.Button()
         Me.EnableCheckBox = New System.Windows.Forms.CheckBox()
         Me.NinthButton = New System.Windows.Forms.Button()
         Me.TenthButton = New System.Windows.Forms.Button()
@@ -144,16 +144,16 @@ Partial Class frmInitialize
         Me.DescriptionLabel.TabIndex = BlobReader.ReadInt32(3072)
         Me.DescriptionLabel.Text = StringBlob.ReadString(2686)
         '
-        'ConnectButton
+        'ReadButton
         '
-        Me.ConnectButton.Anchor = CType(BlobReader.ReadInt32(3076), System.Windows.Forms.AnchorStyles)
-        Me.ConnectButton.Enabled = BlobReader.ReadInt32(3080) <> 0
-        Me.ConnectButton.Location = New System.Drawing.Point(BlobReader.ReadInt32(3084), BlobReader.ReadInt32(3088))
-        Me.ConnectButton.Name = StringBlob.ReadString(6838)
-        Me.ConnectButton.Size = New System.Drawing.Size(BlobReader.ReadInt32(3092), BlobReader.ReadInt32(3096))
-        Me.ConnectButton.TabIndex = BlobReader.ReadInt32(3100)
-        Me.ConnectButton.Text = StringBlob.ReadString(6863)
-        Me.ConnectButton.UseVisualStyleBackColor = BlobReader.ReadInt32(3104) <> 0
+        Me.ReadButton.Anchor = CType(BlobReader.ReadInt32(3076), System.Windows.Forms.AnchorStyles)
+        Me.ReadButton.Enabled = BlobReader.ReadInt32(3080) <> 0
+        Me.ReadButton.Location = New System.Drawing.Point(BlobReader.ReadInt32(3084), BlobReader.ReadInt32(3088))
+        Me.ReadButton.Name = StringBlob.ReadString(6838)
+        Me.ReadButton.Size = New System.Drawing.Size(BlobReader.ReadInt32(3092), BlobReader.ReadInt32(3096))
+        Me.ReadButton.TabIndex = BlobReader.ReadInt32(3100)
+        Me.ReadButton.Text = StringBlob.ReadString(6863)
+        Me.ReadButton.UseVisualStyleBackColor = BlobReader.ReadInt32(3104) <> 0
         '
         'TagListBox
         '
@@ -209,14 +209,14 @@ Partial Class frmInitialize
         Me.PortComboBox.Size = New System.Drawing.Size(BlobReader.ReadInt32(3348), BlobReader.ReadInt32(3352))
         Me.PortComboBox.TabIndex = BlobReader.ReadInt32(3356)
         '
-        'ScanButton
+        'ConnectButton
         '
-        Me.ScanButton.Location = New System.Drawing.Point(BlobReader.ReadInt32(3360), BlobReader.ReadInt32(3364))
-        Me.ScanButton.Name = StringBlob.ReadString(2540)
-        Me.ScanButton.Size = New System.Drawing.Size(BlobReader.ReadInt32(3368), BlobReader.ReadInt32(3372))
-        Me.ScanButton.TabIndex = BlobReader.ReadInt32(3376)
-        Me.ScanButton.Text = StringBlob.ReadString(2561)
-        Me.ScanButton.UseVisualStyleBackColor = BlobReader.ReadInt32(3380) <> 0
+        Me.ConnectButton.Location = New System.Drawing.Point(BlobReader.ReadInt32(3360), BlobReader.ReadInt32(3364))
+        Me.ConnectButton.Name = StringBlob.ReadString(2540)
+        Me.ConnectButton.Size = New System.Drawing.Size(BlobReader.ReadInt32(3368), BlobReader.ReadInt32(3372))
+        Me.ConnectButton.TabIndex = BlobReader.ReadInt32(3376)
+        Me.ConnectButton.Text = StringBlob.ReadString(2561)
+        Me.ConnectButton.UseVisualStyleBackColor = BlobReader.ReadInt32(3380) <> 0
         '
         'QuaternaryButton
         '
@@ -236,15 +236,15 @@ Partial Class frmInitialize
         Me.EpcTextBox.Size = New System.Drawing.Size(BlobReader.ReadInt32(3420), BlobReader.ReadInt32(3424))
         Me.EpcTextBox.TabIndex = BlobReader.ReadInt32(3428)
         '
-        'FifthButton
+        'WriteEpcButton
         '
-        Me.FifthButton.Enabled = BlobReader.ReadInt32(3432) <> 0
-        Me.FifthButton.Location = New System.Drawing.Point(BlobReader.ReadInt32(3436), BlobReader.ReadInt32(3440))
-        Me.FifthButton.Name = StringBlob.ReadString(3801)
-        Me.FifthButton.Size = New System.Drawing.Size(BlobReader.ReadInt32(3444), BlobReader.ReadInt32(3448))
-        Me.FifthButton.TabIndex = BlobReader.ReadInt32(3452)
-        Me.FifthButton.Text = StringBlob.ReadString(3822)
-        Me.FifthButton.UseVisualStyleBackColor = BlobReader.ReadInt32(3456) <> 0
+        Me.WriteEpcButton.Enabled = BlobReader.ReadInt32(3432) <> 0
+        Me.WriteEpcButton.Location = New System.Drawing.Point(BlobReader.ReadInt32(3436), BlobReader.ReadInt32(3440))
+        Me.WriteEpcButton.Name = StringBlob.ReadString(3801)
+        Me.WriteEpcButton.Size = New System.Drawing.Size(BlobReader.ReadInt32(3444), BlobReader.ReadInt32(3448))
+        Me.WriteEpcButton.TabIndex = BlobReader.ReadInt32(3452)
+        Me.WriteEpcButton.Text = StringBlob.ReadString(3822)
+        Me.WriteEpcButton.UseVisualStyleBackColor = BlobReader.ReadInt32(3456) <> 0
         '
         'CaptionLabel
         '
@@ -284,27 +284,27 @@ Partial Class frmInitialize
         Me.ProgressLabel.TabIndex = BlobReader.ReadInt32(3556)
         Me.ProgressLabel.Text = StringBlob.ReadString(7083)
         '
-        'ErrorLabel
+        'ChipIdLabel
         '
-        Me.ErrorLabel.Anchor = CType(BlobReader.ReadInt32(3560), System.Windows.Forms.AnchorStyles)
-        Me.ErrorLabel.AutoSize = BlobReader.ReadInt32(3564) <> 0
-        Me.ErrorLabel.BackColor = System.Drawing.SystemColors.Window
-        Me.ErrorLabel.Location = New System.Drawing.Point(BlobReader.ReadInt32(3568), BlobReader.ReadInt32(3572))
-        Me.ErrorLabel.Name = StringBlob.ReadString(7090)
-        Me.ErrorLabel.Size = New System.Drawing.Size(BlobReader.ReadInt32(3576), BlobReader.ReadInt32(3580))
-        Me.ErrorLabel.TabIndex = BlobReader.ReadInt32(3584)
-        Me.ErrorLabel.Text = StringBlob.ReadString(2686)
+        Me.ChipIdLabel.Anchor = CType(BlobReader.ReadInt32(3560), System.Windows.Forms.AnchorStyles)
+        Me.ChipIdLabel.AutoSize = BlobReader.ReadInt32(3564) <> 0
+        Me.ChipIdLabel.BackColor = System.Drawing.SystemColors.Window
+        Me.ChipIdLabel.Location = New System.Drawing.Point(BlobReader.ReadInt32(3568), BlobReader.ReadInt32(3572))
+        Me.ChipIdLabel.Name = StringBlob.ReadString(7090)
+        Me.ChipIdLabel.Size = New System.Drawing.Size(BlobReader.ReadInt32(3576), BlobReader.ReadInt32(3580))
+        Me.ChipIdLabel.TabIndex = BlobReader.ReadInt32(3584)
+        Me.ChipIdLabel.Text = StringBlob.ReadString(2686)
         '
-        'EighthButton
+        'StopButton
         '
-        Me.EighthButton.Anchor = CType(BlobReader.ReadInt32(3588), System.Windows.Forms.AnchorStyles)
-        Me.EighthButton.Enabled = BlobReader.ReadInt32(3592) <> 0
-        Me.EighthButton.Location = New System.Drawing.Point(BlobReader.ReadInt32(3596), BlobReader.ReadInt32(3600))
-        Me.EighthButton.Name = StringBlob.ReadString(7109)
-        Me.EighthButton.Size = New System.Drawing.Size(BlobReader.ReadInt32(3604), BlobReader.ReadInt32(3608))
-        Me.EighthButton.TabIndex = BlobReader.ReadInt32(3612)
-        Me.EighthButton.Text = StringBlob.ReadString(6863)
-        Me.EighthButton.UseVisualStyleBackColor = BlobReader.ReadInt32(3616) <> 0
+        Me.StopButton.Anchor = CType(BlobReader.ReadInt32(3588), System.Windows.Forms.AnchorStyles)
+        Me.StopButton.Enabled = BlobReader.ReadInt32(3592) <> 0
+        Me.StopButton.Location = New System.Drawing.Point(BlobReader.ReadInt32(3596), BlobReader.ReadInt32(3600))
+        Me.StopButton.Name = StringBlob.ReadString(7109)
+        Me.StopButton.Size = New System.Drawing.Size(BlobReader.ReadInt32(3604), BlobReader.ReadInt32(3608))
+        Me.StopButton.TabIndex = BlobReader.ReadInt32(3612)
+        Me.StopButton.Text = StringBlob.ReadString(6863)
+        Me.StopButton.UseVisualStyleBackColor = BlobReader.ReadInt32(3616) <> 0
         '
         'EnableCheckBox
         '
@@ -391,9 +391,9 @@ Partial Class frmInitialize
         Me.Controls.Add(Me.TenthButton)
         Me.Controls.Add(Me.NinthButton)
         Me.Controls.Add(Me.EnableCheckBox)
-        Me.Controls.Add(Me.EighthButton)
+        Me.Controls.Add(Me.StopButton)
         Me.Controls.Add(Me.ProgressLabel)
-        Me.Controls.Add(Me.ErrorLabel)
+        Me.Controls.Add(Me.ChipIdLabel)
         Me.Controls.Add(Me.SeventhButton)
         Me.Controls.Add(Me.SixthButton)
         Me.Controls.Add(Me.CaptionLabel)
@@ -402,16 +402,16 @@ Partial Class frmInitialize
         Me.Controls.Add(Me.MainStatusStrip)
         Me.Controls.Add(Me.DetailLabel)
         Me.Controls.Add(Me.DescriptionLabel)
-        Me.Controls.Add(Me.ConnectButton)
+        Me.Controls.Add(Me.ReadButton)
         Me.Controls.Add(Me.TagListBox)
         Me.Controls.Add(Me.SecondaryButton)
         Me.Controls.Add(Me.NoteLabel)
         Me.Controls.Add(Me.PowerUpDown)
         Me.Controls.Add(Me.PortComboBox)
-        Me.Controls.Add(Me.ScanButton)
+        Me.Controls.Add(Me.ConnectButton)
         Me.Controls.Add(Me.QuaternaryButton)
         Me.Controls.Add(Me.EpcTextBox)
-        Me.Controls.Add(Me.FifthButton)
+        Me.Controls.Add(Me.WriteEpcButton)
         Me.Name = StringBlob.ReadString(7353)
         Me.StartPosition = CType(BlobReader.ReadInt32(3840), System.Windows.Forms.FormStartPosition)
         Me.Text = StringBlob.ReadString(7353)
