@@ -36,7 +36,7 @@ Public Class frmFlashFirmware
 
         Dim hwCountRet As FTDI.StatusCode = FTDI.StatusCode.SUCCESS
         Dim numDevs As UInt32 = 1
-        Dim FTDButton As String = Nothing
+        Dim readerSerial As String = Nothing
         Dim ret As FTDI.StatusCode = FTDI.StatusCode.SUCCESS
 
         ' Call FTDI function
@@ -66,7 +66,7 @@ Public Class frmFlashFirmware
                 ' When several matching devices are attached, the serial number of the last one in
                 ' the list is returned.
                 If Devinfo.ID = GEMINI_UHF_PID OrElse Devinfo.ID = M6e_DevKit_PID Then
-                    FTDButton = Devinfo.SerialNumber
+                    readerSerial = Devinfo.SerialNumber
                 End If
                 Log(LogLevel.Info, "Dev Flags=" & String.Format("{0}", Devinfo.Flags))
                 Log(LogLevel.Info, "Dev Type=" & Devinfo.Type.ToString())
@@ -78,7 +78,7 @@ Public Class frmFlashFirmware
             Next
         End If
 
-        Return FTDButton
+        Return readerSerial
     End Function
 
     Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
@@ -154,7 +154,7 @@ Public Class frmFlashFirmware
             ' is.
             If ret Then
                 tagInfoevent = False
-                StartReader(True)
+                EnableFlashing(True)
             Else
                 ReaderStatusLabel.Text = My.Resources.NoTmReader
             End If
@@ -174,7 +174,7 @@ Public Class frmFlashFirmware
     ''' <summary>
     ''' Passing False also clears the firmware text; passing True leaves it as it is.
     ''' </summary>
-    Private Sub StartReader(ByVal enable As Boolean)
+    Private Sub EnableFlashing(ByVal enable As Boolean)
         If Not enable Then
             FirmwareStatusLabel.Text = ""
         End If
@@ -240,31 +240,31 @@ Public Class frmFlashFirmware
                 ' The model chosen here also picks which bundled image the flash button writes.
                 selectedHardware = CType(rdrInfo.HardwareVersion, HardwareVersions)
 
-                Dim old_HW_VER As Version = New Version(0, 0, 0, 0)
+                Dim minFWVersion As Version = New Version(0, 0, 0, 0)
 
                 Select Case selectedHardware
                     ' 9xx and Gemini
                     Case HardwareVersions.NANO_DEV_KIT, HardwareVersions.GEMINI_UHF_READER
-                        old_HW_VER = minUpgradeFWVersion9xx
+                        minFWVersion = minUpgradeFWVersion9xx
                         ' M6e DevKit
                     Case HardwareVersions.M6e_DEV_KIT
-                        old_HW_VER = minUpgradeFWVersionM6e_DevKit
+                        minFWVersion = minUpgradeFWVersionM6e_DevKit
                         ' M6e Nano
                     Case HardwareVersions.M6e_NANO
-                        old_HW_VER = minUpgradeFWVersionM6e_Nano
+                        minFWVersion = minUpgradeFWVersionM6e_Nano
                 End Select
 
                 'Check the HW
-                Dim hw_Ver As Integer = 1
+                Dim fwComparison As Integer = 1
                 Dim FwStatus As String = ""
 
                 'compare HW & FW version
-                hw_Ver = Fwver.CompareTo(old_HW_VER)
+                fwComparison = Fwver.CompareTo(minFWVersion)
 
                 ' Version.CompareTo orders by major, minor, build, then revision. Only firmware
                 ' below the model minimum enables the flash button here; equal or newer firmware
                 ' only updates the status text.
-                Select Case hw_Ver
+                Select Case fwComparison
 
                     Case -1
                         FwStatus = My.Resources.NewestFW
@@ -305,7 +305,7 @@ Public Class frmFlashFirmware
                     Case M5eControl.CtrlState.Stopped
                         ReaderStatusLabel.Text = My.Resources.ReaderStopped
                         'Enable the flash button
-                        StartReader(True)
+                        EnableFlashing(True)
                 End Select
             End If
 
