@@ -131,7 +131,7 @@ Public Class frmMassTagClear
             If (mRdrMgr.Disconnect(0)) Then
                 bTagListUnique = True
                 ConnectButton.Text = "Connect"
-                DisplayVerifyState((False))
+                DisplayVerifyState(False)
             Else
                 ReaderStatusLabel.Text = "Disconnect Failed"
             End If
@@ -202,7 +202,7 @@ Public Class frmMassTagClear
                 ReaderStatusLabel.Text = "Connected"
                 bTagListUnique = True
                 ConnectButton.Text = "Disconnect"
-                DisplayVerifyState((True))
+                DisplayVerifyState(True)
             Else
                 ReaderStatusLabel.Text = "Disconnected"
             End If
@@ -230,12 +230,12 @@ Public Class frmMassTagClear
     ''' updates the Status column.
     ''' </summary>
     Private Sub AddTagTIDToList(ByVal tr As TagRecord)
-        Dim row As Integer = TagListView.Items.IndexOfKey((tr.TagTID))
+        Dim row As Integer = TagListView.Items.IndexOfKey(tr.TagTID)
         ' Row numbers are 1-based in arrival order: with 3 rows, the next new tag gets "4".
         Dim nNewIndex As Integer = TagListView.Items.Count + 1
 
 
-        If (row = (-1)) Then
+        If (row = -1) Then
             Dim lvi As ListViewItem = New ListViewItem(New String() {CStr(nNewIndex), tr.TagTID, tr.NewTag.ToString, tr.Status.ToString})
             lvi.Name = tr.TagTID
             TagListView.Items.Add(lvi)
@@ -249,15 +249,15 @@ Public Class frmMassTagClear
         ' results only update the list.
         If (tr.Status = TagRecord.TagStatus.Verified) Then
             intMassTagVerifiedCount = intMassTagVerifiedCount + 1
-            Dim [to] As TagObservation = New TagObservation
-            With [to]
+            Dim observation As TagObservation = New TagObservation
+            With observation
                 .Antenna = 0
                 .ObservationDate = tr.LastSeen
                 .ObsType = TagObservation.ObservationType.TagVerified
                 .RFIDTID = tr.TagTID
                 .EPCData = tr.NewTag.EPCString
             End With
-            Banjo_DBManager.LogTagObservation(([to]))
+            Banjo_DBManager.LogTagObservation(observation)
         End If
         ' The label shows verified records, not the number of rows.
         CountLabel.Text = intMassTagVerifiedCount.ToString
@@ -279,10 +279,10 @@ Public Class frmMassTagClear
         End Try
     End Sub
 
-    Private Sub FTV_Status(ByVal Sender As Object, ByVal tr As TagRecord, ByVal bSuccess As Boolean, ByVal message As String) Handles mRdrMgr.MassTagWriteResult
+    Private Sub MassTagWriteResult(ByVal Sender As Object, ByVal tr As TagRecord, ByVal bSuccess As Boolean, ByVal message As String) Handles mRdrMgr.MassTagWriteResult
         Try
             If (InvokeRequired = True) Then
-                BeginInvoke(New M5eControl.MassTagWriteResultDelegate(AddressOf FTV_Status), New Object() {Sender, tr, bSuccess, message})
+                BeginInvoke(New M5eControl.MassTagWriteResultDelegate(AddressOf MassTagWriteResult), New Object() {Sender, tr, bSuccess, message})
                 Return
             End If
 
@@ -343,7 +343,7 @@ Public Class frmMassTagClear
                     ReaderStatusLabel.Text = "Stopped"
                     ' Stopped returns the form to its disconnected layout: Clear is disabled, the
                     ' port controls are enabled, and the button reads Connect.
-                    DisplayVerifyState((False))
+                    DisplayVerifyState(False)
                 Case M5eControl.CtrlState.ReadingTag
                     ReaderStatusLabel.Text = "Reading Tag"
                 Case M5eControl.CtrlState.WritingTag
