@@ -50,7 +50,7 @@ Public Class frmSearch
         RemoveHandler thisReader.RFIDTagsRead, AddressOf Reader_TagsRead
         RemoveHandler thisReader.ConnectionStatusChanged, AddressOf Reader_ConnectionStatusChanged
 
-        Dim blnResult As Boolean = thisReader.Disconnect(0)
+        thisReader.Disconnect(0)
 
         thisReader = Nothing
 
@@ -79,35 +79,34 @@ Public Class frmSearch
     End Sub
 
     Private Sub Reader_TagsRead(ByVal reader As M5eControl, ByVal tags As List(Of C1G2.RFIDTag))
-        Dim mblnIsTagView As Boolean
-        Dim mintNewIndex As Integer
+        Dim blnIsTagView As Boolean
+        Dim intNewIndex As Integer
         If (Me.InvokeRequired()) Then
             Me.BeginInvoke(New M5eControl.RFIDTagsReadDelegate(AddressOf Reader_TagsRead), reader, tags)
         Else
             ' The grid shows only the latest batch of tags.
             TagListGrid.Rows.Clear()
-            mblnIsTagView = False
+            blnIsTagView = False
             For Each thisTag As C1G2.RFIDTag In tags
-                mintNewIndex = -1
-                mintNewIndex = TagListGrid.Rows.Add(New String() {thisTag.EPCString, thisTag.RSSI.ToString()})
+                intNewIndex = TagListGrid.Rows.Add(New String() {thisTag.EPCString, thisTag.RSSI.ToString()})
 
                 'Keep the filtered tag selected.
                 If (thisTag.EPCString = mstrTagFilter) Then
                     ' VB compares a Nothing filter as "", so with no filter set only an empty
                     ' EPC reaches here.
-                    TagListGrid.Rows(mintNewIndex).Selected = True
-                    mblnIsTagView = True
+                    TagListGrid.Rows(intNewIndex).Selected = True
+                    blnIsTagView = True
                 Else
-                    TagListGrid.Rows(mintNewIndex).Selected = False
+                    TagListGrid.Rows(intNewIndex).Selected = False
                 End If
 
             Next
 
             'Attempt to maintain the sort order, whatever it is.
-            TagListGrid.Sort(New TagIdRowComparer(System.Windows.Forms.SortOrder.Descending))
+            TagListGrid.Sort(New RssiRowComparer(System.Windows.Forms.SortOrder.Descending))
 
             ' Unless the filtered tag was found, no row stays selected.
-            If (Not mblnIsTagView) Then TagListGrid.ClearSelection()
+            If (Not blnIsTagView) Then TagListGrid.ClearSelection()
 
         End If
 
@@ -157,16 +156,16 @@ Public Class frmSearch
     ''' Only a click clears the filter, not the selection changes made in code, such as those in
     ''' Reader_TagsRead. A double-click clicks first, then sets the filter again.
     ''' </summary>
-    Private Sub TagListGrid_SelectionChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TagListGrid.CellClick
+    Private Sub TagListGrid_CellClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TagListGrid.CellClick
         'If they click something, they want to see it.
         mstrTagFilter = Nothing
     End Sub
 
     ''' <summary>
-    ''' Despite its name, this compares column 1 (RSSI) as Integer; an order other than Ascending or
-    ''' Descending keeps ascending.
+    ''' Compares column 1 (RSSI) as Integer; an order other than Ascending or Descending keeps
+    ''' ascending.
     ''' </summary>
-    Private NotInheritable Class TagIdRowComparer
+    Private NotInheritable Class RssiRowComparer
         Implements System.Collections.IComparer
         Private sortModifier As Integer = 1
 
