@@ -38,11 +38,10 @@ Public Class Form1
     Private Sub ShutDownReader()
         Try
             If mReader IsNot Nothing Then
-                Dim bStopped As Boolean = mReader.StopReading()
+                mReader.StopReading()
                 mReader.Disconnect()
             End If
         Catch ex As Exception
-            Dim a As Exception = ex
         End Try
     End Sub
 
@@ -65,7 +64,7 @@ Public Class Form1
                     If baudRate = 9600 Then Exit For '- Don't set the baud rate if we're running along the factory default: 921600 is not a default value.
                     ' The reader is moved to 921600 and then reopened at that speed, because the
                     ' link only works at the reader's current rate.
-                    Dim bBaudSet As Boolean = mReader.SetBaudRate(921600)
+                    mReader.SetBaudRate(921600)
                     ShutDownReader()
                     ConnectToPortBaudRate(portName, 921600)
                     Exit For
@@ -97,8 +96,7 @@ Public Class Form1
 
 
         Catch ex As Exception
-            Dim a As Exception = ex
-            NorthernApex.Logger.Log(NorthernApex.Logger.LogLevel.Error, "Failed to connect to reader: {0}", a.Message)
+            NorthernApex.Logger.Log(NorthernApex.Logger.LogLevel.Error, "Failed to connect to reader: {0}", ex.Message)
         End Try
 
         Return bResult
@@ -133,7 +131,7 @@ Public Class Form1
 
         Dim sStr As String
         For Each sStr In lPortNames
-            Dim pos As Integer = cboPort.Items.Add(sStr)
+            cboPort.Items.Add(sStr)
         Next
 
         'Find the first entry
@@ -226,7 +224,7 @@ Public Class Form1
     End Sub
 
     Private Sub btnClearTagBuffer_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClearTagBuffer.Click
-        Dim bCleared As Boolean = mReader.ClearTagBuffer()
+        mReader.ClearTagBuffer()
 
     End Sub
 
@@ -267,7 +265,7 @@ Public Class Form1
         If mReader.Read(t, MetaDataFlags.ALL, 500) Then
             Dim i As ListViewItem = New ListViewItem(t.EPCString)
             i.Tag = t.EPC
-            Dim lAdded As ListViewItem = Me.lsvTags.Items.Add(i)
+            Me.lsvTags.Items.Add(i)
         End If
 
     End Sub
