@@ -58,24 +58,24 @@ Public Class Banjo_DBManager
                 Dim Tag96 = CardData.EVXTag
                 Dim VALVE128_ = CardData.ValveTag
                 If Tag96 IsNot Nothing Then
-                    SQLCmd_.Parameters.Add(New SqlParameter("@UserBank", CType(CType(Tag96, EVXA96).TagUSER, Integer)))
-                    SQLCmd_.Parameters.Add(New SqlParameter("@TIDBank", CType(CType(Tag96, EVXA96).TagTID, Integer)))
-                    SQLCmd_.Parameters.Add(New SqlParameter("@ReservedBank", CType(CType(Tag96, EVXA96).TagRES, Integer)))
-                    SQLCmd_.Parameters.Add(New SqlParameter("@EPCBank", CType(CType(Tag96, EVXA96).TagEPC, String)) With {.Size = 16, .IsNullable = True})
-                    SQLCmd_.Parameters.Add(New SqlParameter("@UserBankValid", CType(CType(Tag96, EVXA96).IsValidUSER, Integer)))
-                    SQLCmd_.Parameters.Add(New SqlParameter("@TIDBankValid", CType(CType(Tag96, EVXA96).IsValidTID, Integer)))
-                    SQLCmd_.Parameters.Add(New SqlParameter("@ReservedBankValid", CType(CType(Tag96, EVXA96).IsValidRES, Integer)))
-                    SQLCmd_.Parameters.Add(New SqlParameter("@EPCBankValid", CType(CType(Tag96, EVXA96).IsValidEPC, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@UserBank", CType(Tag96.TagUSER, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@TIDBank", CType(Tag96.TagTID, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@ReservedBank", CType(Tag96.TagRES, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@EPCBank", Tag96.TagEPC) With {.Size = 16, .IsNullable = True})
+                    SQLCmd_.Parameters.Add(New SqlParameter("@UserBankValid", CType(Tag96.IsValidUSER, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@TIDBankValid", CType(Tag96.IsValidTID, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@ReservedBankValid", CType(Tag96.IsValidRES, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@EPCBankValid", CType(Tag96.IsValidEPC, Integer)))
 
                 ElseIf VALVE128_ IsNot Nothing Then
-                    SQLCmd_.Parameters.Add(New SqlParameter("@UserBank", CType(CType(VALVE128_, VALVE128).TagUSER, Integer)))
-                    SQLCmd_.Parameters.Add(New SqlParameter("@TIDBank", CType(CType(VALVE128_, VALVE128).TagTID, Integer)))
-                    SQLCmd_.Parameters.Add(New SqlParameter("@ReservedBank", CType(CType(VALVE128_, VALVE128).TagRES, Integer)))
-                    SQLCmd_.Parameters.Add(New SqlParameter("@EPCBank", CType(CType(VALVE128_, VALVE128).TagEPC, String)) With {.Size = 16, .IsNullable = True})
-                    SQLCmd_.Parameters.Add(New SqlParameter("@UserBankValid", CType(CType(VALVE128_, VALVE128).IsValidUSER, Integer)))
-                    SQLCmd_.Parameters.Add(New SqlParameter("@TIDBankValid", CType(CType(VALVE128_, VALVE128).IsValidTID, Integer)))
-                    SQLCmd_.Parameters.Add(New SqlParameter("@ReservedBankValid", CType(CType(VALVE128_, VALVE128).IsValidRES, Integer)))
-                    SQLCmd_.Parameters.Add(New SqlParameter("@EPCBankValid", CType(CType(VALVE128_, VALVE128).IsValidEPC, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@UserBank", CType(VALVE128_.TagUSER, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@TIDBank", CType(VALVE128_.TagTID, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@ReservedBank", CType(VALVE128_.TagRES, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@EPCBank", VALVE128_.TagEPC) With {.Size = 16, .IsNullable = True})
+                    SQLCmd_.Parameters.Add(New SqlParameter("@UserBankValid", CType(VALVE128_.IsValidUSER, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@TIDBankValid", CType(VALVE128_.IsValidTID, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@ReservedBankValid", CType(VALVE128_.IsValidRES, Integer)))
+                    SQLCmd_.Parameters.Add(New SqlParameter("@EPCBankValid", CType(VALVE128_.IsValidEPC, Integer)))
                 Else
                     ' Observations of any other type still get a row, with every bank column and
                     ' bank-valid flag set to NULL.
@@ -112,8 +112,7 @@ Public Class Banjo_DBManager
     Friend Shared Function TestConnection(ByVal ConnStr_ As String) As Boolean
         Dim Ret = False
         Using SQLConn_ = New SqlConnection(ConnStr_)
-            Dim bp = ""
-            Ret = TryOpenConnection(SQLConn_, bp)
+            Ret = TryOpenConnection(SQLConn_)
         End Using
         Return Ret
     End Function
@@ -153,8 +152,7 @@ Public Class Banjo_DBManager
         End Try
         ' Only connections to the tracking DB server update the shared status. BuildConnectionString
         ' uses that server, so its connections always qualify.
-        Dim State_ As String = SQLConn_.DataSource
-        If State_ = My.Settings.TrackingDbServer Then
+        If SQLConn_.DataSource = My.Settings.TrackingDbServer Then
             SendConnectionStateEvent(_serviceStatus, Ret_, ErrMsg_)
         End If
         Return Ret_
