@@ -53,12 +53,12 @@ Public Class MassTagWriteManager
     End Function
 
     Private Function GetRandomEPCValue() As EPCMemory
-        Dim ValWards(14) As UInt16
+        Dim ValWords(14) As UInt16
         Dim r As Random = New Random()
         For ctr As Integer = 0 To 14
             Dim Val As UInt16 = CType(r.Next(UInt16.MinValue, UInt16.MaxValue), UInt16)
             Val += (CType(r.Next(UInt16.MinValue, UInt16.MaxValue), UInt16) << 1)
-            ValWards(ctr) = Val
+            ValWords(ctr) = Val
         Next
         GetRandomEPCValue = New EPCMemory(240, New UInt16() {&HFF0, &HDC0, 3, 1, 9, 1, &H5EB, &H785, _
             0, 0, 0, 0, 0, 0, 0})
@@ -85,15 +85,15 @@ Public Class MassTagWriteManager
                 BArr(LSByteIDX - 1) = Byte.MinValue
                 If BArr(LSByteIDX - 2) = Byte.MaxValue Then
                     BArr(LSByteIDX - 2) = Byte.MinValue
-                    BArr(LSByteIDX - 3) += CType(1, Byte)
+                    BArr(LSByteIDX - 3) += 1
                 Else
-                    BArr(LSByteIDX - 2) += CType(1, Byte)
+                    BArr(LSByteIDX - 2) += 1
                 End If
             Else
-                BArr(LSByteIDX - 1) += CType(1, Byte)
+                BArr(LSByteIDX - 1) += 1
             End If
         Else
-            BArr(LSByteIDX) += CType(1, Byte)
+            BArr(LSByteIDX) += 1
         End If
 
         Dim br As ByteReader = New ByteReader(BArr)
