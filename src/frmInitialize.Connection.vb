@@ -102,13 +102,13 @@ Partial Public Class frmInitialize
     End Sub
 
     Private Sub LoadDeviceList()
-        Dim adi As String() = MercuryFactory.GetPortNames()
+        Dim portNames As String() = MercuryFactory.GetPortNames()
         PortComboBox.Items.Clear()
         ' Only the port IDs are sorted. Matching serial numbers are appended after them unsorted,
         ' and the last one appended stays selected.
-        Array.Sort(Of String)(adi)
-        For Each devID As String In adi
-            PortComboBox.Items.Add(devID)
+        Array.Sort(Of String)(portNames)
+        For Each portName As String In portNames
+            PortComboBox.Items.Add(portName)
         Next
 
         Dim devList As List(Of FTDI.DeviceInfo)
