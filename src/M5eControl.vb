@@ -288,16 +288,7 @@ Public Class M5eControl
     Public Sub PerformRFIDTagReads(ByVal rounds As Integer)
         If Not IsConnected Then Return
         SetState(CtrlState.ReadingTag)
-        Dim tags As List(Of RFIDTag) = Nothing
-        SyncLock mLock
-            Dim count As Byte
-            mReader.ClearTagBuffer()
-            For i As Integer = 1 To rounds
-                mReader.ReadTagMultiple(ReadTimeout, count)
-            Next
-            If Not mReader.ReadTagCache(MetaDataFlags.ALL, tags) Then tags = New List(Of RFIDTag)
-        End SyncLock
-        RaiseEvent RFIDTagsRead(Me, tags)
+        RaiseEvent RFIDTagsRead(Me, ReadField(rounds))
         SetState(CtrlState.Stopped)
     End Sub
 
@@ -315,15 +306,25 @@ Public Class M5eControl
     End Sub
 
     Private Sub ReadRound()
+        RaiseEvent RFIDTagsRead(Me, ReadField(1))
+    End Sub
+
+    ''' <summary>
+    ''' Empties the tag buffer, reads the field the given number of times and returns every tag
+    ''' seen, once each.
+    ''' </summary>
+    Private Function ReadField(ByVal rounds As Integer) As List(Of RFIDTag)
         Dim tags As List(Of RFIDTag) = Nothing
         SyncLock mLock
             Dim count As Byte
             mReader.ClearTagBuffer()
-            mReader.ReadTagMultiple(ReadTimeout, count)
+            For i As Integer = 1 To rounds
+                mReader.ReadTagMultiple(ReadTimeout, count)
+            Next
             If Not mReader.ReadTagCache(MetaDataFlags.ALL, tags) Then tags = New List(Of RFIDTag)
         End SyncLock
-        RaiseEvent RFIDTagsRead(Me, tags)
-    End Sub
+        Return tags
+    End Function
 
     ''' <summary>
     ''' Writes the EPC to the one tag in the field and reports the outcome.
