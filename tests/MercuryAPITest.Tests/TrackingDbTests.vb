@@ -64,47 +64,53 @@ Public Class TrackingDbTests
                                   TagObservation.ObservationType.TagVerified, 0) With {.Antenna = 2}
     End Function
 
-    <Fact>
-    Public Sub EachKindOfObservationIsStoredWithItsValues()
+    ''' <summary>
+    ''' Runs the work from an unknown service state and returns the state changes it raised.
+    ''' </summary>
+    Private Shared Function StatesDuring(ByVal work As Action) As List(Of ServiceStatus.ServiceState)
         Dim states As New List(Of ServiceStatus.ServiceState)
         Dim handler As ServiceStateChangedDelegate = Sub(status) states.Add(status.State)
         Banjo_DBManager._serviceStatus.State = ServiceStatus.ServiceState.Unknown
         AddHandler Banjo_DBManager.DBConnectionStateChange, handler
         Try
-            Using server As New TrackingDbServer()
-                Assert.Null(Banjo_DBManager.LogTagObservation(Observation("E5D0123456780000DEADBEEF")))
-                Assert.Null(Banjo_DBManager.LogTagObservation(Observation("E6F0ABCD000100020123456789ABCDEF")))
-                Assert.Null(Banjo_DBManager.LogTagObservation(Observation("3334257BF40C0E400000162E")))
-
-                Dim rows As String() = server.Rows()
-                Assert.Equal(3, rows.Length)
-                Assert.Equal("banjo_TagObservations ObservationDate=2026-12-15T09:08:07.0000000 RFIDTID=E2003412013CFF0012345601 Valid=1 " &
-                             "UserBank=4660 TIDBank=22136 ReservedBank=0 EPCBank=DEADBEEF UserBankValid=1 TIDBankValid=1 ReservedBankValid=0 EPCBankValid=1 " &
-                             "Antenna=2 AntennaValid=1 ErrorCode=0", rows(0))
-                Assert.Contains("UserBank=43981 TIDBank=1 ReservedBank=2 EPCBank=0123456789ABCDEF UserBankValid=1 TIDBankValid=1 ReservedBankValid=1 EPCBankValid=1", rows(1))
-                Assert.Contains("Valid=1 UserBank=NULL TIDBank=NULL ReservedBank=NULL EPCBank=NULL UserBankValid=NULL", rows(2))
-                Assert.True(Banjo_DBManager.IsServiceConnected(Banjo_DBManager.GalaxyTrackDB_ServiceName))
-            End Using
+            work()
         Finally
             RemoveHandler Banjo_DBManager.DBConnectionStateChange, handler
         End Try
+        Return states
+    End Function
+
+    <Fact>
+    Public Sub EachKindOfObservationIsStoredWithItsValues()
+        Dim states As List(Of ServiceStatus.ServiceState) = StatesDuring(
+            Sub()
+                Using server As New TrackingDbServer()
+                    Assert.Null(Banjo_DBManager.LogTagObservation(Observation("E5D0123456780000DEADBEEF")))
+                    Assert.Null(Banjo_DBManager.LogTagObservation(Observation("E6F0ABCD000100020123456789ABCDEF")))
+                    Assert.Null(Banjo_DBManager.LogTagObservation(Observation("3334257BF40C0E400000162E")))
+
+                    Dim rows As String() = server.Rows()
+                    Assert.Equal(3, rows.Length)
+                    Assert.Equal("banjo_TagObservations ObservationDate=2026-12-15T09:08:07.0000000 RFIDTID=E2003412013CFF0012345601 Valid=1 " &
+                                 "UserBank=4660 TIDBank=22136 ReservedBank=0 EPCBank=DEADBEEF UserBankValid=1 TIDBankValid=1 ReservedBankValid=0 EPCBankValid=1 " &
+                                 "Antenna=2 AntennaValid=1 ErrorCode=0", rows(0))
+                    Assert.Contains("UserBank=43981 TIDBank=1 ReservedBank=2 EPCBank=0123456789ABCDEF UserBankValid=1 TIDBankValid=1 ReservedBankValid=1 EPCBankValid=1", rows(1))
+                    Assert.Contains("Valid=1 UserBank=NULL TIDBank=NULL ReservedBank=NULL EPCBank=NULL UserBankValid=NULL", rows(2))
+                    Assert.True(Banjo_DBManager.IsServiceConnected(Banjo_DBManager.GalaxyTrackDB_ServiceName))
+                End Using
+            End Sub)
         Assert.Equal(ServiceStatus.ServiceState.Connected, Assert.Single(states))
     End Sub
 
     <Fact>
     Public Sub NoServerGivesNotConnected()
-        Dim states As New List(Of ServiceStatus.ServiceState)
-        Dim handler As ServiceStateChangedDelegate = Sub(status) states.Add(status.State)
-        Banjo_DBManager._serviceStatus.State = ServiceStatus.ServiceState.Unknown
-        AddHandler Banjo_DBManager.DBConnectionStateChange, handler
-        Try
-            TrackingDbServer.PointSettingsAt(TrackingDbServer.FreePort())
-            Dim response As DBResponse = Banjo_DBManager.LogTagObservation(Observation("3334257BF40C0E400000162E"))
-            Assert.Equal(ErrorCode.DatabaseNotConnected, response.ErrCode)
-            Assert.False(Banjo_DBManager.IsServiceConnected(Banjo_DBManager.GalaxyTrackDB_ServiceName))
-        Finally
-            RemoveHandler Banjo_DBManager.DBConnectionStateChange, handler
-        End Try
+        Dim states As List(Of ServiceStatus.ServiceState) = StatesDuring(
+            Sub()
+                TrackingDbServer.PointSettingsAt(TrackingDbServer.FreePort())
+                Dim response As DBResponse = Banjo_DBManager.LogTagObservation(Observation("3334257BF40C0E400000162E"))
+                Assert.Equal(ErrorCode.DatabaseNotConnected, response.ErrCode)
+                Assert.False(Banjo_DBManager.IsServiceConnected(Banjo_DBManager.GalaxyTrackDB_ServiceName))
+            End Sub)
         Assert.Equal(ServiceStatus.ServiceState.Disconnected, Assert.Single(states))
     End Sub
 
